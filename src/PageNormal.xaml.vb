@@ -1,0 +1,558 @@
+#Region "Imports Statements"
+Imports System
+Imports System.Runtime.InteropServices
+Imports System.Windows
+Imports System.Windows.Ink
+Imports System.Windows.Controls.InkCanvasEditingMode
+Imports System.Windows.Media
+Imports System.Windows.Media.Imaging
+Imports System.Windows.Controls
+Imports System.Windows.Input
+Imports System.Windows.Shapes
+Imports System.Windows.Threading
+Imports Pscs
+#End Region
+Partial Public Class PageNormal
+	Inherits System.Windows.Controls.Page
+#Region "Variables Declaration"
+
+    Private hasEdited As Boolean = False
+    Friend mBgMode As BgMode = BgMode.BgTransp_semi
+    Private mCuMode As opMode
+
+    Private mPrePenMode As opMode
+    ''' <summary>
+    ''' 获取或设置一个值，说明上个非图片、EVA、视频的模式
+    ''' </summary>
+    ''' <value></value>
+    ''' <returns></returns>
+    ''' <remarks></remarks>
+   Public Property PrePenMode() As opMode
+        Get
+            Return mPrePenMode
+        End Get
+        Set(ByVal value As opMode)
+            mPrePenMode = value
+        End Set
+    End Property
+    ''' <summary>
+    ''' The size is taken from the primary screen only, once, when the page is created.
+    ''' </summary>
+    Private ScrW As Double = SystemParameters.PrimaryScreenWidth
+    Private ScrH As Double = SystemParameters.PrimaryScreenHeight
+    ''' <summary>
+    ''' Alpha 10 of 255 is about 4% opacity.
+    ''' </summary>
+    Private bshTranSemi As New SolidColorBrush(Color.FromArgb(CType(10, Byte), CType(0, Byte), CType(0, Byte), CType(255, Byte))) '半透明，有底色兰色
+    Dim R As System.Windows.Shapes.Shape
+    Dim CuShape As System.Windows.Shapes.Shape
+    Dim CuStroke As Windows.Ink.Stroke
+    Dim CuTextBox As CtrlTextBox
+    Friend CurTool
+    Friend CuBackImgS As BitmapImage
+    Private CP As Point
+    Private AngRota As Double = 0.0
+    Public bolDrawing As Boolean
+    Private bolMoving As Boolean
+    Private beginTimeTicks As Long
+    Private CuPageIndex As Integer
+
+    Private mInkColor As Color = Colors.Red
+    Private mInkColorF As Color = Colors.Transparent
+    Private mInkW As Double = 5.0
+    Private mInkH As Double = 5.0
+    Private minkAngle As Single = 45.0
+    Private mPreSelectedImage As String
+    Private op, op_pre As Point
+    Private PtsLine As StylusPointCollection
+    Private mMWin As WinMain
+
+    Friend CuSound As CtrlMp3
+
+    Friend WithEvents CuNewSound As CTRLMP3New
+
+    Friend LineStyle As DoubleCollection
+
+    Friend ActInkCan As InkCanvas
+    Friend ActCtrltb As CtrlTextBox
+    Public Declare Function BitBlt Lib "gdi32.dll" (ByVal hdcDest As IntPtr, ByVal nXDest As Int32, ByVal nYDest As Int32, ByVal nWidth As Int32, ByVal nHeight As Int32, ByVal hdcSrc As IntPtr, ByVal nXSrc As Int32, ByVal nYSrc As Int32, ByVal dwRop As Int32) As Boolean 'GDI.dll中的一个函数
+    Friend BeginOP As Point
+    Public SpCls As BaseSp
+
+
+    Friend sImportOrBackImg As String = "import" 'is the pic set as background or imported
+
+    Private _editingOperationCount As Integer
+
+    Friend WithEvents NewCmdCls As New ClsCommand
+    Private intEraseCount As Integer
+
+    'scale ANGLE
+    Private oScx, oScy, oAngRot As Double
+    Private nScx, nScy, nAngRot As Double
+    Private oPts As ArrayList, mPtCenter As Point
+    Private mLastScaleLength As Double, mLastAngRot As Double
+    Private Const mRadiansToDegrees As Double = 57.29577951308232 ' 180 / Math.PI.
+    Private mCanManObject As Boolean = False
+    Private test As Integer = 0
+    Private t0 As Long
+
+#End Region
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+#Region "Property"
+    Dim dt As DispatcherTimer
+    Dim img As System.Drawing.Image
+
+    Dim miNumber As Integer
+
+    Property Number() As Integer
+
+        Get
+            Return miNumber
+        End Get
+        Set(ByVal value As Integer)
+            miNumber = value
+        End Set
+    End Property
+
+
+    Public WithEvents ActMP As PlayerElment
+    Public WithEvents ActFlash As CtrlFlash
+
+    Private PossageSpotLigth As Boolean = False
+    Public PossagePt As Point
+
+    Friend WithEvents Page1 As PageNormal
+    Friend WithEvents myGrid0 As Grid
+    Friend WithEvents myDrapCan0 As DragCanvas
+    Friend WithEvents BackInkCan0 As InkCanvas
+    Friend WithEvents CanScreenShot As Canvas
+    Friend WithEvents CanMask As Canvas
+    Friend WithEvents CanMagn As Canvas
+    Friend WithEvents magnifierCanvas As Canvas
+    Friend WithEvents magnifierEllipse As Ellipse
+
+    Public visualHost As MyVisualHost = New MyVisualHost()
+    Public IsShowed As Boolean = False
+
+
+    Public Property IsAnnotating() As Boolean
+        Get
+            Return mIsAnnotating
+        End Get
+        Set(ByVal value As Boolean)
+            mIsAnnotating = value
+        End Set
+    End Property
+    Private mIsAnnotating As Boolean = False
+
+    Public Property MWin() As WinMain
+        Get
+            Return mMWin
+        End Get
+        Set(ByVal value As WinMain)
+            mMWin = value
+        End Set
+    End Property
+
+
+    Public Property CuMode() As opMode
+        Get
+            Return mCuMode
+        End Get
+        Set(ByVal value As opMode)
+            mCuMode = value
+        End Set
+    End Property
+
+
+    ''' <summary>
+    ''' If set BgMode to BgMode.888 means shift from current BgMode to another BgMode; otherwise got BgMode enum number
+    ''' You should do the Read action first and then do the Write action
+    ''' </summary>
+    ''' <value></value>
+    ''' <returns></returns>
+    ''' <remarks></remarks>
+    Public Property CuBgMode() As BgMode
+        Get
+            Return mBgMode
+        End Get
+        Set(ByVal value As BgMode)
+            If value = BgMode.BgMode_888 Then
+                If mBgMode = BgMode.BgTransp Or mBgMode = BgMode.BgImage Or mBgMode = BgMode.BgBlack Then
+                    mBgMode = BgMode.BgTransp_semi
+                Else
+                    ' Stepping with += 1 relies on the declaration order of BgMode: the member
+                    ' after the current one is the next background in the cycle, and the three
+                    ' modes above wrap back to BgTransp_semi.
+                    mBgMode += 1
+                End If
+            Else
+                mBgMode = value
+            End If
+
+            Select Case (mBgMode)
+                Case BgMode.BgTransp_semi
+                    Me.myDrapCan0.Background = bshTranSemi
+                    Me.BackInkCan0.Background = Brushes.Transparent
+                    Me.Background = Brushes.Transparent
+
+                Case BgMode.BgWhite
+                    Me.myDrapCan0.Background = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#FFFFFFFF"), Color))
+                    Me.BackInkCan0.Background = Brushes.Transparent
+                    Me.Background = Brushes.Transparent
+
+                Case BgMode.BgBlack
+                    Me.myDrapCan0.Background = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#FF000000"), Color))
+                    Me.BackInkCan0.Background = Brushes.Transparent
+                    Me.Background = Brushes.Transparent
+
+                Case BgMode.BgTransp
+                    Me.myDrapCan0.Background = New SolidColorBrush(Colors.Transparent)
+                    Me.BackInkCan0.Background = Brushes.Transparent
+                    Me.Background = Brushes.Transparent
+
+                Case BgMode.BgImage
+                    Me.setBackPicture(BgPath)
+                    ' #03ffffff is white at alpha 3 of 255, about 1% opacity, so the image or
+                    ' video beneath shows through almost unchanged.
+                    Me.BackInkCan0.Background = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#03ffffff"), Color))
+
+                Case BgMode.bgImageS
+                    System.Windows.Forms.Application.DoEvents()
+                    Me.mMWin.setBackSPicture(Me)
+                    Me.BackInkCan0.Background = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#03ffffff"), Color))
+
+                Case BgMode.bgVideo
+                    Me.mMWin.setBackSVideo(Me)
+                    Me.BackInkCan0.Background = New SolidColorBrush(CType(ColorConverter.ConvertFromString("#03ffffff"), Color))
+
+            End Select
+            ' Any assignment marks the page as edited, even one that leaves the mode as it was.
+            hasEdited = True
+        End Set
+    End Property
+
+
+    Public Property InkW() As Short
+        Get
+            ' CType from Double to Short rounds rather than truncating, so a height of 1.5 from
+            ' W/4 reads back as 2.
+            Return CType(Me.mInkW, Short)
+        End Get
+        Set(ByVal value As Short)
+            'example code: set back cavans's drawing attributes (new white brush for new strokes in erase mode)
+            Me.mInkW = CType(value, Short)
+            If Me.CuMode = opMode.Pen Then
+                ' In Pen mode the tip is flattened to a third of the width at 45 degrees, e.g.
+                ' width 6 gives height 2. Otherwise the tip is round, with height equal to width.
+                Me.mInkH = Me.mInkW / 3
+                Me.minkAngle = 45
+            Else
+                Me.mInkH = Me.mInkW
+                Me.minkAngle = 0
+            End If
+            ' The clamps run after the height is derived, so width 2 in Pen mode gives 0.67, which
+            ' becomes 1.
+            If Me.mInkW < 1 Then Me.mInkW = 1
+            If Me.mInkH < 1 Then Me.mInkH = 1
+
+            Me.BackInkCan0.DefaultDrawingAttributes.Width = Me.mInkW
+
+            If Not Me.ActInkCan Is Nothing Then
+                ' The angle is forced back to 45 whenever an active canvas exists, overriding the
+                ' 0 chosen above for non-pen modes.
+                minkAngle = 45
+                Me.ActInkCan.DefaultDrawingAttributes.Width = Me.mInkW
+                ' In Pen mode the active canvas gets height W/4, not the W/3 set above, and this
+                ' value is not clamped to 1: width 12 gives 3 rather than 4, and width 2 gives
+                ' 0.5.
+                If Me.CuMode = opMode.Pen Then Me.mInkH = Me.mInkW / 4
+                Me.ActInkCan.DefaultDrawingAttributes.Height = Me.mInkH
+                Me.ActInkCan.DefaultDrawingAttributes.StylusTipTransform = New System.Windows.Media.RotateTransform(minkAngle).Value
+            End If
+
+            Dim ob As Object
+            For i As Short = 0 To Me.myDrapCan0.Children.Count - 1
+                ob = Me.myDrapCan0.Children.Item(i)
+                ' Children are matched by type name, and each CtrlXps child receives the new
+                ' width.
+                If ob.GetType.Name = "CtrlXps" Then
+                    DirectCast(ob, CtrlXps).InkW = Me.mInkW
+                    If Me.CuMode = opMode.Pen Then Me.mInkH = Me.mInkW / 4
+                    Me.ActInkCan.DefaultDrawingAttributes.Height = Me.mInkH
+                    Me.ActInkCan.DefaultDrawingAttributes.StylusTipTransform = New System.Windows.Media.RotateTransform(minkAngle).Value
+                End If
+            Next
+        End Set
+    End Property
+
+    Public Property InkH() As Short
+        Get
+            Return CType(Me.mInkH, Short)
+        End Get
+        Set(ByVal value As Short)
+            'example code: set back cavans's drawing attributes (new white brush for new strokes in erase mode)
+            Me.mInkH = CType(value, Short)
+            ' A zero or negative height is raised to 1. The tip angle is left as the width setter
+            ' set it.
+            If Me.mInkH < 1 Then Me.mInkH = 1
+
+            Me.BackInkCan0.DefaultDrawingAttributes.Height = Me.mInkH
+            If Not Me.ActInkCan Is Nothing Then
+                Me.ActInkCan.DefaultDrawingAttributes.Height = Me.mInkH
+            End If
+
+        End Set
+    End Property
+
+    Public Property inkColor() As Color
+        Get
+            Return Me.mInkColor
+        End Get
+        Set(ByVal value As Color)
+            Me.mInkColor = value
+            Me.BackInkCan0.DefaultDrawingAttributes.Color = Me.mInkColor
+            ' Every colour change also turns pressure sensitivity on and curve fitting off on the
+            ' back canvas.
+            Me.BackInkCan0.DefaultDrawingAttributes.IgnorePressure = False
+            Me.BackInkCan0.DefaultDrawingAttributes.FitToCurve = False
+            If Not Me.ActInkCan Is Nothing Then
+                Me.ActInkCan.DefaultDrawingAttributes.Color = Me.mInkColor
+                ' The highlighter setting reaches only the active canvas, not BackInkCan0.
+                Me.ActInkCan.DefaultDrawingAttributes.IsHighlighter = Me.MWin.IsHighlighter
+
+            End If
+
+
+            Dim ob As Object
+            For i As Short = 0 To Me.myDrapCan0.Children.Count - 1
+                ob = Me.myDrapCan0.Children.Item(i)
+                If ob.GetType.Name = "CtrlXps" Then
+                    DirectCast(ob, CtrlXps).InkColor = Me.mInkColor
+                    ' When isMiniToolBar is 1, XPS children never highlight, whatever the main
+                    ' window's setting.
+                    If isMiniToolBar = 1 Then
+                        DirectCast(ob, CtrlXps).IsHighLight = False
+                    Else
+                        DirectCast(ob, CtrlXps).IsHighLight = Me.MWin.IsHighlighter
+                    End If
+
+                End If
+            Next
+        End Set
+    End Property
+
+
+    Public Property inkColorF() As Color
+        Get
+            Return Me.mInkColorF
+        End Get
+        Set(ByVal value As Color)
+            Me.mInkColorF = value
+        End Set
+    End Property
+#End Region
+
+
+    Private Sub PageNormal_Drop(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles Me.Drop
+
+        ' GetData returns Nothing when the drop is not a list of files.
+        Dim strs() As String = e.Data.GetData(System.Windows.DataFormats.FileDrop)
+        If strs Is Nothing Then Exit Sub
+        Dim ptDragCurr As Point
+        ptDragCurr = e.GetPosition(myDrapCan0)
+
+
+        Dim strFileExt As String
+        For Each Filename As String In strs
+            ' With no dot, LastIndexOf returns -1 and the whole lowercased name becomes the
+            ' extension, which normally matches no case and is ignored.
+            strFileExt = Filename.Substring(Filename.LastIndexOf(".") + 1).ToLower
+            Select Case strFileExt
+                Case "jpg", "gif", "png", "bmp", "jpeg"
+                    '                          pic 绘制在画布上
+                    If sImportOrBackImg = "import" Then
+
+                        Dim newInkImage As InkCanImage = Me.AddInkImage(Filename, Nothing)
+                        newInkImage.DefaultDrawingAttributes.FitToCurve = BackInkCan0.DefaultDrawingAttributes.FitToCurve
+                        newInkImage.DefaultDrawingAttributes.IgnorePressure = BackInkCan0.DefaultDrawingAttributes.IgnorePressure
+                        ' The new canvas is centred on the drop point, e.g. a 200-wide image
+                        ' dropped at X 500 gets Left 400.
+                        Dim dx As Double = ptDragCurr.X - newInkImage.Width / 2
+                        Dim dy As Double = ptDragCurr.Y - newInkImage.Height / 2
+                        Canvas.SetLeft(newInkImage, dx)
+                        Canvas.SetTop(newInkImage, dy)
+                        NewCmdCls.RecImgCan(Me.myDrapCan0, newInkImage, dx, dy)
+                    Else
+                        Me.setBackPicture(Filename)
+                    End If
+                Case "wmv", "avi", "asf", "mpg"
+                    Dim newInkVideo As InkCanVideo = Me.AddInkVideo(Filename)
+                    newInkVideo.DefaultDrawingAttributes.FitToCurve = BackInkCan0.DefaultDrawingAttributes.FitToCurve
+                    newInkVideo.DefaultDrawingAttributes.IgnorePressure = BackInkCan0.DefaultDrawingAttributes.IgnorePressure
+                    Dim dx As Double = ptDragCurr.X - newInkVideo.Width / 2
+                    Dim dy As Double = ptDragCurr.Y - newInkVideo.Height / 2
+                    Canvas.SetLeft(newInkVideo, dx)
+                    Canvas.SetTop(newInkVideo, dy)
+                    NewCmdCls.RecImgCan(Me.myDrapCan0, newInkVideo, dx, dy)
+
+                Case "mp3", "wma", "wav", "mid"
+                    ' Sounds are placed at 200,200, not at the drop point.
+                    AddSound(Filename, 200, 200)
+                Case "eps", "pts", "abu"
+                    Me.MWin.OpenFile(Filename)
+                Case "xps"
+                    Dim xpsctl As CtrlXps = New CtrlXps
+                    xpsctl.XpsFile = Filename
+                    xpsctl.LoadXps()
+                    xpsctl.ParentPag = Me
+                    myDrapCan0.Children.Add(xpsctl)
+            End Select
+
+        Next
+        ' DragDropEffects.None tells the drag source that nothing was moved or copied from it.
+        e.Effects = DragDropEffects.None
+    End Sub
+
+    Private Sub PageNormal_Initialized(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Initialized
+        Me.myDrapCan0.Height = ScrH
+        Me.myDrapCan0.Width = ScrW
+        Me.BackInkCan0.Width = Me.myDrapCan0.Width
+        Me.BackInkCan0.Height = Me.myDrapCan0.Height
+        Canvas.SetLeft(Me.BackInkCan0, 0)
+        DragCanvas.SetCanBeDragged(Me.BackInkCan0, False)
+        Me.myDrapCan0.AllowDragOutOfView = True
+        ' The background ink canvas is the active canvas until something else is assigned.
+        Me.ActInkCan = Me.BackInkCan0
+        Me.Width = ScrW
+        Me.Height = ScrH
+        Me.IsShowed = False
+        ' The handler is attached to the current Strokes collection; if BackInkCan0.Strokes is
+        ' later replaced, the new collection is not watched.
+        AddHandler Me.BackInkCan0.Strokes.StrokesChanged, AddressOf Strokes_StrokesChanged
+    End Sub
+
+    Public Sub PageClearVideo()
+        Dim c As Object
+        For Each c In Me.myDrapCan0.Children
+            ' InkCanVideoF is tested before InkCanVideo because any name containing InkCanVideoF
+            ' also contains InkCanVideo; swapping the branches would send those children to the
+            ' PlayerElment cast.
+            If c.name.ToString.IndexOf("InkCanVideoF") >= 0 Then
+                CType(c, CtrlFlash).CloseVedio()
+            ElseIf c.name.ToString.IndexOf("InkCanVideo") >= 0 Then
+                CType(c, PlayerElment).CloseVedio()
+
+            End If
+        Next
+    End Sub
+
+
+    Private Sub NewCmdCls_PlayCompleted(ByVal sender As Object) Handles NewCmdCls.PlayCompleted
+        Me.MWin.SetToPlay()
+    End Sub
+
+    Private Sub PageNormal_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
+
+        NewCmdCls.Pag = Me
+
+        ' The watermark is only added when HardwareNotFound is True; otherwise the page returns
+        ' here.
+        If Me.MWin.HardwareNotFound = False Then
+            Return
+        End If
+
+        ' Loaded can fire more than once for the same page, so IsShowed stops visualHost from
+        ' being inserted twice.
+        If IsShowed Then
+            Exit Sub
+        End If
+
+        visualHost.SetCuPageMode(NewCmdCls.Pag.CuBgMode)
+        Dim ptOrg As New Point(40, 20)
+        Dim ptCentor As New Point(40, 60)
+        Dim ptOrg2 As New Point(40, 90)
+        visualHost.ShowWaterMarkInfo(ptOrg, ptCentor, ptOrg2)
+        ' Index 0 puts the watermark at the bottom of the canvas's z-order, under every later
+        ' child.
+        Me.myDrapCan0.Children.Insert(0, visualHost)
+        IsShowed = True
+
+        Return
+    End Sub
+
+    ''' <summary>
+    ''' Set the canvas 0's up and down
+    ''' </summary>
+    ''' <param name="n"></param>
+    ''' <remarks></remarks>
+    Public Sub PageUp(ByVal n As String)
+        If n = "Up" Then
+
+            ' The vertical offset stays between 0 and -ScrH, i.e. at most one screen height of ink
+            ' can be scrolled into view. At 1080 pixels high that is 36 steps of 30.
+            Dim newTop As Double = Canvas.GetTop(Me.BackInkCan0) + 30.0
+            If newTop > 0 Then newTop = 0.0
+            Canvas.SetTop(Me.BackInkCan0, newTop)
+
+        Else
+            ' Any value of n other than "Up" scrolls down.
+            Dim newTop As Double = Canvas.GetTop(Me.BackInkCan0) - 30.0
+            If newTop < -ScrH Then newTop = -ScrH
+            Canvas.SetTop(Me.BackInkCan0, newTop)
+        End If
+
+    End Sub
+
+    Private Sub BackInkCan0_Gesture(ByVal sender As System.Object, ByVal e As System.Windows.Controls.InkCanvasGestureEventArgs)
+        Dim mInkCan As System.Windows.Controls.InkCanvas = CType(sender, System.Windows.Controls.InkCanvas)
+        ' Index 0 is the result with the highest confidence; only a Strong result acts.
+        Dim result As System.Windows.Ink.GestureRecognitionResult = e.GetGestureRecognitionResults(0)
+        If result.RecognitionConfidence = System.Windows.Ink.RecognitionConfidence.Strong Then
+            Select Case result.ApplicationGesture
+                Case System.Windows.Ink.ApplicationGesture.ScratchOut
+                    ' Strokes count as hit when at least 10 percent of their length lies inside
+                    ' the gesture's bounds.
+                    Dim hitStrokes As System.Windows.Ink.StrokeCollection = mInkCan.Strokes.HitTest(e.Strokes.GetBounds(), 10)
+                    If hitStrokes.Count > 0 Then
+                        mInkCan.Strokes.Remove(hitStrokes)
+                    End If
+                Case System.Windows.Ink.ApplicationGesture.Square
+                Case System.Windows.Ink.ApplicationGesture.Triangle
+                Case System.Windows.Ink.ApplicationGesture.Right
+                Case System.Windows.Ink.ApplicationGesture.Left
+                Case System.Windows.Ink.ApplicationGesture.Up
+                Case System.Windows.Ink.ApplicationGesture.Down
+            End Select
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Restore the pen mode in OffScreenImage pages
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub Restore2PenMode()
+        ' Any PrePenMode not listed below falls back to "pen".
+        Dim strPenMode As String = "pen"
+        Select Case Me.PrePenMode
+            Case opMode.Pencil
+                strPenMode = "pencil"
+            Case opMode.Pen
+                strPenMode = "pen"
+            Case opMode.multipen
+                strPenMode = "multipen"
+            Case opMode.zineng
+                strPenMode = "zineng"
+        End Select
+        ' BeginInvoke queues SwitchPen at Render priority and returns at once, so CuMode on the
+        ' next line is set before SwitchPen runs.
+        Me.MWin.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Render, New System.Windows.Threading.DispatcherOperationCallback(AddressOf MWin.SwitchPen), strPenMode)
+        Me.CuMode = Me.PrePenMode
+    End Sub
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class WinMain
+    Inherits System.Windows.Window
+
+End Class
