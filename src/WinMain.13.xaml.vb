@@ -12,4 +12,185 @@ Imports MILCore
 Partial Public Class WinMain
     Inherits System.Windows.Window
 
+    ''' <summary>
+    ''' The tool dispatcher: turns a toolbar, menu, mini toolbar or pen-hardware tag into its
+    ''' action. Tags are matched in lower case; a tag that names no action is left alone.
+    ''' </summary>
+    Public Sub cbMouseLeftButtonUp(ByVal cbTag As String, ByVal sender As Object)
+        Select Case cbTag.ToLower
+            ' Drawing and editing modes
+            Case "pen" : SetOpMode(opMode.Pen)
+            Case "pencil" : SetOpMode(opMode.Pencil)
+            Case "penhl" : SetOpMode(opMode.PenHL)
+            Case "zineng" : SetOpMode(opMode.zineng)
+            Case "multipen" : SetOpMode(opMode.multipen)
+            Case "line" : SetOpMode(opMode.Line)
+            Case "rect" : SetOpMode(opMode.Rect)
+            Case "elli" : SetOpMode(opMode.Ellipse)
+            Case "curl" : SetOpMode(opMode.Bezier)
+            Case "geoline" : SetOpMode(opMode.ShpLine)
+            Case "georect" : SetOpMode(opMode.ShpRectangle)
+            Case "geoelli" : SetOpMode(opMode.ShpEllipse)
+            Case "circler" : SetOpMode(opMode.ShpCircle)
+            Case "circled" : SetOpMode(opMode.ShpCircle2)
+            Case "circle3" : SetOpMode(opMode.ShpCircle3)
+            Case "paral" : SetOpMode(opMode.ShpParallelogram)
+            Case "triangle" : SetOpMode(opMode.ShpTriangle)
+            Case "square" : SetOpMode(opMode.ShpSquare)
+            Case "coordinate" : SetOpMode(opMode.ShpCoordinate)
+            Case "polygon" : SetOpMode(opMode.ShpRegPolygon)
+            Case "textbox" : SetOpMode(opMode.Text)
+            Case "fill" : SetOpMode(opMode.Fill)
+            Case "arrow" : SetOpMode(opMode.Arrow)
+            Case "pointer" : SetOpMode(opMode.BlackPointer)
+            Case "selection" : SetOpMode(opMode.Selection)
+            Case "move" : SetOpMode(opMode.Move)
+            Case "zoom" : SetOpMode(opMode.Zoom)
+            Case "rotation" : SetOpMode(opMode.Rotation)
+            Case "scxzoom" : SetOpMode(opMode.Rotate)
+            Case "erasepoint" : SetOpMode(opMode.ErasePoint)
+            Case "erasestroke" : SetOpMode(opMode.EraseStroke)
+            Case "eraseobject" : SetOpMode(opMode.EraseObject)
+            Case "magnifier", "spotlight"
+                DoMenuItem(cbTag)
+
+            Case "undo" : CuPage.Undo()
+            Case "redo" : CuPage.Redo()
+
+            ' Pages: the thumbnail list follows the page shown.
+            Case "prev"
+                ShowPrevPage()
+                LBPageShot.SelectedIndex = CuPageIndex
+            Case "next"
+                ShowNextPage()
+                LBPageShot.SelectedIndex = CuPageIndex
+            Case "first"
+                ShowFirstPage()
+            Case "last"
+                ShowLastPage()
+                LBPageShot.SelectedIndex = CuPageIndex
+            Case "new"
+                AddVisualToLB(NewPage())
+
+            Case "cut", "copy", "paste", "delete"
+                EditSelection(cbTag.ToLower)
+
+            Case "import"
+                ImportFiles()
+
+            Case "windows"
+                ' The board hides behind the floating toolbar.
+                MixTB.Show()
+                MixTB.Topmost = True
+                MixTB_windows()
+
+            Case "modewhite"
+                ChangeBackMode(BgMode.BgWhite)
+                setModeImg(BgMode.BgWhite)
+            Case "modeblack"
+                ChangeBackMode(BgMode.BgBlack)
+                setModeImg(BgMode.BgBlack)
+            Case "modeimg"
+                ChangeBackMode(BgMode.BgImage)
+                setModeImg(BgMode.BgImage)
+            Case "modetranpr_semi"
+                ChangeBackMode(BgMode.BgTransp_semi)
+                setModeImg(BgMode.BgTransp_semi)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Cut, copy, paste and delete work on the lasso selection of the active layer, or else on
+    ''' the current shape, which CopyCutShp keeps for the paste.
+    ''' </summary>
+    Private Sub EditSelection(ByVal sCmd As String)
+        Dim ink As InkCanvas = CuPage.ActInkCan
+        Dim bolSelected As Boolean = ink.GetSelectedStrokes.Count > 0 Or ink.GetSelectedElements.Count > 0
+        Select Case sCmd
+            Case "cut", "copy"
+                If bolSelected Then
+                    If sCmd = "cut" Then ink.CutSelection() Else ink.CopySelection()
+                    CopyCutShp = Nothing
+                ElseIf CuSp IsNot Nothing Then
+                    CopyCutShp = CuSp
+                    If sCmd = "cut" Then
+                        CuSp.RemoveFromParent()
+                        CuSp = Nothing
+                    End If
+                End If
+            Case "paste"
+                If CopyCutShp Is Nothing Then
+                    If ink.CanPaste Then ink.Paste()
+                Else
+                    ' The copy lands a little beside the original.
+                    Dim shp As BaseSp = Activator.CreateInstance(CopyCutShp.GetType, CuPage.BackInkCan0)
+                    For i As Integer = 0 To CopyCutShp.PtCount - 1
+                        shp.AddPoint(CopyCutShp.Pt(i) + New Vector(20, 20))
+                    Next
+                    shp.Stroke = CopyCutShp.Stroke
+                    shp.Fill = CopyCutShp.Fill
+                    shp.StrokeThickness = CopyCutShp.StrokeThickness
+                    shp.StrokeDashArray = CopyCutShp.StrokeDashArray
+                    CuPage.AddspObject(shp)
+                    CopyCutShp = shp
+                End If
+            Case "delete"
+                If bolSelected Then
+                    ink.Strokes.Remove(ink.GetSelectedStrokes)
+                    For Each el As UIElement In ink.GetSelectedElements
+                        ink.Children.Remove(el)
+                    Next
+                ElseIf CuSp IsNot Nothing Then
+                    CuSp.RemoveFromParent()
+                    CuSp = Nothing
+                End If
+        End Select
+        SetCtrlBEnable()
+    End Sub
+
+    ''' <summary>
+    ''' Puts pictures, videos, Flash and sound files on the current page.
+    ''' </summary>
+    Private Sub ImportFiles()
+        Dim odlg As New Forms.OpenFileDialog
+        odlg.Filter = "Media Files|*.jpg;*.jpeg;*.gif;*.png;*.bmp;*.wmv;*.avi;*.asf;*.mpg;*.swf;*.mp3;*.wma;*.wav;*.mid"
+        odlg.Multiselect = True
+        If odlg.ShowDialog <> Forms.DialogResult.OK Then Exit Sub
+        For Each fn As String In odlg.FileNames
+            Select Case IO.Path.GetExtension(fn).ToLower
+                Case ".jpg", ".jpeg", ".gif", ".png", ".bmp" : AddInkImage(fn)
+                Case ".wmv", ".avi", ".asf", ".mpg" : AddInkVideoPlayer(fn)
+                Case ".swf" : AddInkFlash(fn)
+                Case ".mp3", ".wma", ".wav", ".mid" : AddSound(fn)
+            End Select
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Enables the buttons whose action depends on the document: previous and next at the
+    ''' ends of the document, and the page bar's move and delete buttons.
+    ''' </summary>
+    Public Sub SetCtrlBEnable()
+        Dim idx As Integer = LBPageShot.SelectedIndex
+        Dim iCnt As Integer = LBPageShot.Items.Count
+        cbPrev.IsEnabled = CuPageIndex > 0
+        cbNext.IsEnabled = CuPageIndex < PageCount - 1
+        cbup.IsEnabled = idx > 0
+        cbfirst.IsEnabled = idx > 0
+        cbdown.IsEnabled = idx < iCnt - 1
+        cblast.IsEnabled = idx < iCnt - 1
+        cbdel.IsEnabled = iCnt > 1
+    End Sub
+
+    ''' <summary>
+    ''' Dispatcher callbacks of the page: the tool button of the given mode is clicked.
+    ''' </summary>
+    Public Function SwClick(ByVal arg As Object) As Object
+        Return Switch2OpMode(CStr(arg))
+    End Function
+
+    Public Function SwitchPen(ByVal arg As Object) As Object
+        Return Switch2OpMode(CStr(arg))
+    End Function
+
 End Class

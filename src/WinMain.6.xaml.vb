@@ -10,9 +10,6 @@ Imports System.IO
 Partial Public Class WinMain
     Inherits System.Windows.Window
 
-    <DllImport("shell32.dll", EntryPoint:="ExtractIconEx")>
-    Public Shared Function ExtractIconEx(ByVal lpszFile As String, ByVal niconIndex As Integer, ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIcons As Integer) As Integer
-    End Function
 
     Public Sub Mn_Click()
 

@@ -10,7 +10,6 @@ Imports System.Xml
 Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
 Imports Microsoft.Samples.CustomControls
-Imports System.ComponentModel.INotifyPropertyChanged
 
 
 Partial Public Class WinMain

@@ -29,9 +29,6 @@ Partial Public Class WinMain
     Friend MiniBar As Object
 
     Public WithEvents MixTB As MixToorbar
-    Friend WithEvents MyFrame1 As System.Windows.Controls.Frame
-    Friend WithEvents tbPages As System.Windows.Controls.TextBlock
-    Friend WithEvents LBPageShot As System.Windows.Controls.ListBox
 
 
 #Region "  Common Properties, Applied to ALL Pages  "

@@ -53,4 +53,11 @@ Partial Public Class WinReg
     End Sub
 
 
+    ' No registration number is accepted here: nothing is stored and the window says so in
+    ' its tip.
+    Private Sub ButReg_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles ButReg.Click
+        LabRegTip.Text = RES("RegTipNot")
+        LabRegTip.Foreground = Media.Brushes.Red
+    End Sub
+
 End Class

@@ -1,0 +1,48 @@
+' Stands in for InkAnalyzer and AnalysisStatus of the Tablet PC ink analysis library (IAWinFX,
+' namespace System.Windows.Ink): the project's own plain stand-in, written from the program's
+' callers. Handwriting recognition is not rebuilt: the analyzer keeps the strokes it is given and
+' reports a finished analysis with no recognised results. It holds no WPF-typed field.
+Imports System.Collections
+
+Namespace System.Windows.Ink
+
+    Public Class InkAnalyzer
+
+        Private mStrokes As New ArrayList
+
+        Public Sub AddStroke(ByVal s As Stroke)
+            mStrokes.Add(s)
+        End Sub
+
+        ' Analysis "runs" at once; there are no results to wait for.
+        Public Function BackgroundAnalyze() As Boolean
+            Return True
+        End Function
+
+        Public Function Analyze() As AnalysisStatus
+            Return New AnalysisStatus(True)
+        End Function
+
+        Public Sub Dispose()
+            mStrokes.Clear()
+        End Sub
+
+    End Class
+
+    Public Class AnalysisStatus
+
+        Private mSuccessful As Boolean
+
+        Public Sub New(ByVal successful As Boolean)
+            mSuccessful = successful
+        End Sub
+
+        Public ReadOnly Property Successful As Boolean
+            Get
+                Return mSuccessful
+            End Get
+        End Property
+
+    End Class
+
+End Namespace
