@@ -191,6 +191,21 @@ Partial Public Class CtrlButton
         End Set
     End Property
 
+    Private mIcojpg As String
+    ' "index:w:h:file.png": the button shows file.png of the program's Image folder.
+    Public Property Icojpg() As String
+        Get
+            Return mIcojpg
+        End Get
+        Set(ByVal value As String)
+            mIcojpg = value
+            ImageSrc = New BitmapImage(New Uri("pack://application:,,,/Image/" & value.Split(":"c)(3)))
+        End Set
+    End Property
+
+    Public Property ToolContext As String
+    Public Property IsCheck As Boolean
+
     Private Sub CtrlButton_IsEnabledChanged(ByVal sender As System.Object, ByVal e As System.Windows.DependencyPropertyChangedEventArgs) Handles Me.IsEnabledChanged
         ' The disabled state shows only Img2, so ImageSrcUnEnable must be set for the button to
         ' show an image while disabled.

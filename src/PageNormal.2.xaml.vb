@@ -144,11 +144,13 @@ Partial Public Class PageNormal
                                 s.StylusPoints = sc
                             Next
                             Dim obCh As Object
-                            ' Every child of BackInkCan0 except SpPoint is cast to BaseSp, so any
-                            ' other kind of child there throws here.
+                            ' Plain ellipses and rectangles move by their InkCanvas position; every
+                            ' other child of BackInkCan0 except SpPoint is cast to BaseSp.
                             For Each obCh In BackInkCan0.Children
                                 Select Case obCh.GetType.Name
                                     Case "SpPoint"
+                                    Case "Ellipse", "Rectangle"
+                                        InkCanvas.SetLeft(obCh, InkCanvas.GetLeft(obCh) + p.X - op.X + CurCanLeft)
                                     Case Else
 
                                         For i As Short = 0 To CType(obCh, BaseSp).pts.Count - 1
@@ -238,6 +240,8 @@ Partial Public Class PageNormal
                             For Each obCh In BackInkCan0.Children
                                 Select Case obCh.GetType.Name
                                     Case "SpPoint"
+                                    Case "Ellipse", "Rectangle"
+                                        InkCanvas.SetTop(obCh, InkCanvas.GetTop(obCh) + p.Y - op.Y + CurCanTop)
                                     Case Else
 
                                         For i As Short = 0 To CType(obCh, BaseSp).pts.Count - 1
@@ -482,6 +486,11 @@ Partial Public Class PageNormal
         AddHandler Shp.PreviewMouseLeftButtonDown, AddressOf Shp_PreviewMouseLeftButtonDown
         AddHandler Shp.PreviewMouseMove, AddressOf Shp_PreviewMouseMove
         AddHandler Shp.PreviewMouseLeftButtonUp, AddressOf Shp_PreviewMouseLeftButtonUp
+        ' Each shape class declares its own CtrlChangeBegin/End, so they are joined through its type.
+        For Each sEv As String In {"CtrlChangeBegin", "CtrlChangeEnd"}
+            Dim ev As System.Reflection.EventInfo = Shp.GetType.GetEvent(sEv)
+            ev.AddEventHandler(Shp, [Delegate].CreateDelegate(ev.EventHandlerType, Me, "Shp_" & sEv))
+        Next
     End Sub
 
     Private Sub TogShowToolBar(Optional ByVal bolShow As Boolean = False)

@@ -138,10 +138,10 @@ Partial Public Class PageNormal
     ''' </summary>
     Private Sub getScreenShot()
 
-        Dim bmpPoint As Drawing.Point = New Drawing.Point(0, 0)
+        Dim bmpPoint As System.Drawing.Point = New System.Drawing.Point(0, 0)
         ' CInt rounds the page size to whole pixels, so a width of 1365.5 becomes 1366.
-        Dim bmp As Drawing.Bitmap = New Drawing.Bitmap(CInt(ScrW), CInt(ScrH))
-        Dim g As Drawing.Graphics = Drawing.Graphics.FromImage(bmp)
+        Dim bmp As System.Drawing.Bitmap = New System.Drawing.Bitmap(CInt(ScrW), CInt(ScrH))
+        Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmp)
 
         ' The copy starts at the screen's top-left corner. Anything beyond ScrW x ScrH is clipped
         ' by bmp.
@@ -163,7 +163,7 @@ Partial Public Class PageNormal
         encoder.Save(fs)
         fs.Close()
         ' The PNG round trip turns the WPF render into a System.Drawing bitmap that g can draw.
-        Dim b2 As Drawing.Bitmap = New Drawing.Bitmap(s)
+        Dim b2 As System.Drawing.Bitmap = New System.Drawing.Bitmap(s)
         g.DrawImage(b2, 0, 0)
         g.Dispose()
         CanScreenShot.Background = New ImageBrush(PublicCls.Bitmap2BitmapImage(bmp, "jpg"))
@@ -220,6 +220,7 @@ Partial Public Class PageNormal
         AddHandler MyInkCan.PreviewMouseLeftButtonDown, AddressOf inkCan_PreviewMouseLeftButtonDown
         AddHandler MyInkCan.PreviewMouseMove, AddressOf inkCan_PreviewMouseMove
         AddHandler MyInkCan.PreviewMouseLeftButtonUp, AddressOf inkCan_PreviewMouseLeftButtonUp
+        AddHandler MyInkCan.PreviewMouseRightButtonDown, AddressOf inkCan_PreviewMouseRightButtonDown
 
 
         AddHandler MyInkCan.SelectionChanged, AddressOf BackInkCan0_SelectionChanged
@@ -258,6 +259,7 @@ Partial Public Class PageNormal
         AddHandler MyInkCan.PreviewMouseLeftButtonDown, AddressOf inkCan_PreviewMouseLeftButtonDown
         AddHandler MyInkCan.PreviewMouseMove, AddressOf inkCan_PreviewMouseMove
         AddHandler MyInkCan.PreviewMouseLeftButtonUp, AddressOf inkCan_PreviewMouseLeftButtonUp
+        AddHandler MyInkCan.PreviewMouseRightButtonDown, AddressOf inkCan_PreviewMouseRightButtonDown
 
 
         AddHandler MyInkCan.SelectionChanged, AddressOf BackInkCan0_SelectionChanged
@@ -344,6 +346,7 @@ Partial Public Class PageNormal
                 AddHandler mIk.PreviewMouseLeftButtonDown, AddressOf inkCan_PreviewMouseLeftButtonDown
                 AddHandler mIk.PreviewMouseMove, AddressOf inkCan_PreviewMouseMove
                 AddHandler mIk.PreviewMouseLeftButtonUp, AddressOf inkCan_PreviewMouseLeftButtonUp
+                AddHandler mIk.PreviewMouseRightButtonDown, AddressOf inkCan_PreviewMouseRightButtonDown
 
 
                 AddHandler mIk.SelectionChanged, AddressOf BackInkCan0_SelectionChanged
@@ -365,7 +368,7 @@ Partial Public Class PageNormal
         End Select
     End Sub
     '添加SVG等文件图片
-    Public Function AddInkImage(ByVal FName As String, Optional Img As Drawing.Image = Nothing) As InkCanImage
+    Public Function AddInkImage(ByVal FName As String, Optional Img As System.Drawing.Image = Nothing) As InkCanImage
 
         Dim mIk As InkCanImage
         ' An empty FName falls back to the Img argument, which is treated as jpg.
@@ -398,6 +401,7 @@ Partial Public Class PageNormal
         AddHandler mIk.PreviewMouseLeftButtonDown, AddressOf inkCan_PreviewMouseLeftButtonDown
         AddHandler mIk.PreviewMouseMove, AddressOf inkCan_PreviewMouseMove
         AddHandler mIk.PreviewMouseLeftButtonUp, AddressOf inkCan_PreviewMouseLeftButtonUp
+        AddHandler mIk.PreviewMouseRightButtonDown, AddressOf inkCan_PreviewMouseRightButtonDown
 
 
         AddHandler mIk.SelectionChanged, AddressOf BackInkCan0_SelectionChanged

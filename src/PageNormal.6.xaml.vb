@@ -228,6 +228,11 @@ Partial Public Class PageNormal
                     End If
                 Next
 
+            Case ModMain.opMode.PenHL, ModMain.opMode.ShpLine, ModMain.opMode.ShpRectangle, ModMain.opMode.ShpEllipse, ModMain.opMode.ShpCircle, ModMain.opMode.ShpCircle2, ModMain.opMode.ShpCircle3, ModMain.opMode.ShpRegPolygon, ModMain.opMode.ShpCoordinate, ModMain.opMode.ShpParallelogram, ModMain.opMode.ShpSquare, ModMain.opMode.ShpTriangle
+                ' Each ink layer inks with the highlighter, or stops inking for a shape tool.
+                For Each ob In myDrapCan0.Children
+                    If ob.GetType.Name.IndexOf("Ink") >= 0 Then SetControlCursor(ob)
+                Next
             Case ModMain.opMode.multipen
 
             Case ModMain.opMode.Bezier

@@ -307,12 +307,14 @@ Partial Public Class PageNormal
                                 Next
                                 myStroke.StylusPoints = pts
                             Next
-                            ' Every child other than SpPoint is cast to BaseSp, so any other child
-                            ' type here throws InvalidCastException.
+                            ' Plain ellipses and rectangles move by their InkCanvas position; every
+                            ' other child except SpPoint is cast to BaseSp.
                             For Each tc In BackInkCan0.Children
                                 Select Case tc.GetType.Name
                                     Case "SpPoint"
 
+                                    Case "Ellipse", "Rectangle"
+                                        InkCanvas.SetLeft(tc, InkCanvas.GetLeft(tc) + p.X - op.X + delta)
                                     Case Else
                                         For i As Int16 = 0 To CType(tc, BaseSp).pts.Count - 1
                                             Dim my As Point
@@ -393,6 +395,8 @@ Partial Public Class PageNormal
                                 Select Case tc.GetType.Name
                                     Case "SpPoint"
 
+                                    Case "Ellipse", "Rectangle"
+                                        InkCanvas.SetTop(tc, InkCanvas.GetTop(tc) + p.Y - op.Y + deltaY)
                                     Case Else
                                         For i As Int16 = 0 To CType(tc, BaseSp).pts.Count - 1
                                             Dim my As Point

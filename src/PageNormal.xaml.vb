@@ -78,6 +78,7 @@ Partial Public Class PageNormal
     Public Declare Function BitBlt Lib "gdi32.dll" (ByVal hdcDest As IntPtr, ByVal nXDest As Int32, ByVal nYDest As Int32, ByVal nWidth As Int32, ByVal nHeight As Int32, ByVal hdcSrc As IntPtr, ByVal nXSrc As Int32, ByVal nYSrc As Int32, ByVal dwRop As Int32) As Boolean 'GDI.dll中的一个函数
     Friend BeginOP As Point
     Public SpCls As BaseSp
+    Private bolSpOpen As Boolean 'SpCls still waits for its third point (circle3, triangle, parallelogram)
 
 
     Friend sImportOrBackImg As String = "import" 'is the pic set as background or imported
@@ -92,7 +93,6 @@ Partial Public Class PageNormal
     Private nScx, nScy, nAngRot As Double
     Private oPts As ArrayList, mPtCenter As Point
     Private mLastScaleLength As Double, mLastAngRot As Double
-    Private Const mRadiansToDegrees As Double = 57.29577951308232 ' 180 / Math.PI.
     Private mCanManObject As Boolean = False
     Private test As Integer = 0
     Private t0 As Long
@@ -126,15 +126,6 @@ Partial Public Class PageNormal
     Private PossageSpotLigth As Boolean = False
     Public PossagePt As Point
 
-    Friend WithEvents Page1 As PageNormal
-    Friend WithEvents myGrid0 As Grid
-    Friend WithEvents myDrapCan0 As DragCanvas
-    Friend WithEvents BackInkCan0 As InkCanvas
-    Friend WithEvents CanScreenShot As Canvas
-    Friend WithEvents CanMask As Canvas
-    Friend WithEvents CanMagn As Canvas
-    Friend WithEvents magnifierCanvas As Canvas
-    Friend WithEvents magnifierEllipse As Ellipse
 
     Public visualHost As MyVisualHost = New MyVisualHost()
     Public IsShowed As Boolean = False
@@ -390,6 +381,8 @@ Partial Public Class PageNormal
                         NewCmdCls.RecImgCan(Me.myDrapCan0, newInkImage, dx, dy)
                     Else
                         Me.setBackPicture(Filename)
+                        ' One picture becomes the background; later drops are imported again.
+                        sImportOrBackImg = "import"
                     End If
                 Case "wmv", "avi", "asf", "mpg"
                     Dim newInkVideo As InkCanVideo = Me.AddInkVideo(Filename)
@@ -440,12 +433,11 @@ Partial Public Class PageNormal
     Public Sub PageClearVideo()
         Dim c As Object
         For Each c In Me.myDrapCan0.Children
-            ' InkCanVideoF is tested before InkCanVideo because any name containing InkCanVideoF
-            ' also contains InkCanVideo; swapping the branches would send those children to the
-            ' PlayerElment cast.
-            If c.name.ToString.IndexOf("InkCanVideoF") >= 0 Then
+            ' Told apart by type: ink video layers and Flash players carry the InkCanVideo name
+            ' prefix too.
+            If TypeOf c Is CtrlFlash Then
                 CType(c, CtrlFlash).CloseVedio()
-            ElseIf c.name.ToString.IndexOf("InkCanVideo") >= 0 Then
+            ElseIf TypeOf c Is PlayerElment Then
                 CType(c, PlayerElment).CloseVedio()
 
             End If
@@ -553,6 +545,306 @@ Partial Public Class PageNormal
         ' next line is set before SwitchPen runs.
         Me.MWin.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Render, New System.Windows.Threading.DispatcherOperationCallback(AddressOf MWin.SwitchPen), strPenMode)
         Me.CuMode = Me.PrePenMode
+    End Sub
+
+    ''' <summary>
+    ''' Puts the page in a tool mode. The ink layers first stop inking and being dragged, then
+    ''' SetControlCursor gives every child what the mode needs; survey tools drag only in Arrow
+    ''' mode, so Move can pan and Rotate can turn them. Magnifier and spotlight start on a fresh
+    ''' screenshot of the page.
+    ''' </summary>
+    Public Sub SetOpMode(ByVal mode As ModMain.opMode)
+        CuMode = mode
+        bolDrawing = False
+        If bolSpOpen Then SpCls.RemoveFromParent()
+        bolSpOpen = False
+        CuStroke = Nothing
+        For Each ob As UIElement In myDrapCan0.Children
+            Select Case ob.GetType.Name
+                Case "InkCanvas", "InkCanImage", "InkCanVideo"
+                    CType(ob, InkCanvas).EditingMode = InkCanvasEditingMode.None
+                    DragCanvas.SetCanBeDragged(ob, False)
+                Case "CtrlTriangle45", "CtrlTriangle30", "CtrlAngle", "CtrlRuler", "CtrlHorizonRuler"
+                    DragCanvas.SetCanBeDragged(ob, mode = opMode.Arrow)
+            End Select
+        Next
+        SetControlCursor()
+
+        CanMagn.Visibility = Visibility.Collapsed
+        CanScreenShot.Visibility = Visibility.Collapsed
+        TogSpotMask(False)
+        If mode = opMode.Magnifier Or mode = opMode.Spotlight Then
+            getScreenShot()
+            TogSpotMask(mode = opMode.Spotlight)
+            CanMagn.Visibility = Visibility.Visible
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Asks for a web address, a file or a page of this document (the Link dialog) and puts a
+    ''' link to it in the middle of the visible part of the page.
+    ''' </summary>
+    Public Sub InsertLink()
+        Dim dlg As New Link
+        dlg.Pag = Me
+        dlg.WMain = MWin
+        dlg.Owner = MWin
+        If dlg.ShowDialog() <> True Then Exit Sub
+
+        Dim lk As New CtrlLink
+        Select Case dlg.TabControl1.SelectedIndex
+            Case 0
+                lk.LinkType = "web"
+                lk.LinkFile = dlg.TBLineAdr.Text.Trim
+            Case 1
+                lk.LinkType = "file"
+                lk.LinkFile = dlg.TBFilePath.Text.Trim
+            Case Else
+                ' The page number as the list shows it, counted from 1.
+                lk.LinkType = "page"
+                lk.LinkFile = dlg.ListBox1.SelectedItem.ToString
+        End Select
+        lk.TitleText = dlg.TBLinkName.Text.Trim
+        If lk.TitleText = "" Then lk.TitleText = lk.LinkFile
+        lk.WMain = MWin
+
+        Dim x As Double = ScrW / 2 - Canvas.GetLeft(myDrapCan0)
+        Dim y As Double = ScrH / 2 - Canvas.GetTop(myDrapCan0)
+        myDrapCan0.Children.Add(lk)
+        Canvas.SetLeft(lk, x)
+        Canvas.SetTop(lk, y)
+        Canvas.SetZIndex(lk, 2000)
+        BringToFront(lk, 3)
+        NewCmdCls.RecImgCan(myDrapCan0, lk, x, y)
+    End Sub
+
+    ''' <summary>
+    ''' A text box of a saved page, as it was saved; the caller places it.
+    ''' </summary>
+    Public Function GetCtrlTextBox(ByVal SerCtrtb As SerTextbox) As CtrlTextBox
+        Dim ctb As CtrlTextBox = NewCtrlTextBox()
+        ctb.TB1.Text = SerCtrtb.txt
+        If SerCtrtb.strokes <> "NoStrokes" Then
+            Dim st As New StrokeCollectionConverter
+            ctb.Ink.Strokes = st.ConvertFromString(SerCtrtb.strokes)
+        End If
+        ctb.TB1.FontSize = SerCtrtb.fSize
+        ctb.TB1.Foreground = New SolidColorBrush(ColorConverter.ConvertFromString(SerCtrtb.fcolor))
+        ctb.TB1.Background = New SolidColorBrush(ColorConverter.ConvertFromString(SerCtrtb.bcolor))
+        ctb.Width = SerCtrtb.tWidth
+        ctb.Height = SerCtrtb.tHeight
+        Return ctb
+    End Function
+
+    Private Function NewCtrlTextBox() As CtrlTextBox
+        Dim ctb As New CtrlTextBox
+        AddHandler ctb.PreviewMouseMove, AddressOf Ctb_PreviewMouseMove
+        AddHandler ctb.GotFocus, AddressOf Ctb_GotFocus
+        AddHandler ctb.LostFocus, AddressOf Ctb_LostFocus
+        Return ctb
+    End Function
+
+    ''' <summary>
+    ''' Kind of ink layer, for ClearPage: 1 clears children and strokes, 2 only the strokes, 3
+    ''' keeps the first two children. The page's canvas, images and videos hold their picture or
+    ''' video as Background, so every child on them was drawn there (1); any other layer keeps its
+    ''' children (2).
+    ''' </summary>
+    Private Function isWhat(ByVal can As InkCanvas) As Short
+        Select Case can.GetType.Name
+            Case "InkCanvas", "InkCanImage", "InkCanVideo"
+                Return 1
+            Case Else
+                Return 2
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' Zooms (Zoom), turns (Rotation) or both (Rotate) the active image or video while the
+    ''' pointer moves about its centre: the scale follows the pointer's distance from the centre,
+    ''' the angle its direction, both against the press.
+    ''' </summary>
+    Private Sub ObjectDoManipulation()
+        Dim p As Point = Mouse.GetPosition(myDrapCan0)
+        Dim ob As Object = ActInkCan
+        If CuMode <> opMode.Rotation AndAlso mLastScaleLength > 0 Then
+            nScx = oScx * Dist2Point(p, mPtCenter) / mLastScaleLength
+            nScy = oScy * Dist2Point(p, mPtCenter) / mLastScaleLength
+            ob.ScX = nScx
+            ob.ScY = nScy
+        End If
+        If CuMode <> opMode.Zoom Then
+            nAngRot = oAngRot + Math.Atan2(p.Y - mPtCenter.Y, p.X - mPtCenter.X) * mRadiansToDegrees - mLastAngRot
+            ob.AngRot = nAngRot
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Starts the drag of the current tool on an ink layer (BackInkCan0, an image or a video),
+    ''' which becomes ActInkCan: the press point op and the shape, stroke, text box, pan or
+    ''' zoom that inkCan_PreviewMouseMove then follows. Object eraser and fill act at once.
+    ''' </summary>
+    Private Sub inkCan_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        ActInkCan = sender
+        Select Case CuMode
+            Case opMode.Text
+                op = e.GetPosition(BackInkCan0)
+                CuTextBox = NewCtrlTextBox()
+                CuTextBox.inkColor = mInkColor
+                CuTextBox.inkW = mInkW
+                myDrapCan0.Children.Add(CuTextBox)
+                Canvas.SetLeft(CuTextBox, op.X)
+                Canvas.SetTop(CuTextBox, op.Y)
+                BringToFront(CuTextBox, 2)
+            Case opMode.ShpLine, opMode.ShpRectangle, opMode.ShpEllipse, opMode.ShpCircle, opMode.ShpCircle2, opMode.ShpCircle3, opMode.ShpRegPolygon, opMode.ShpCoordinate, opMode.ShpParallelogram, opMode.ShpSquare, opMode.ShpTriangle
+                ' A press on a handle reshapes that shape instead.
+                If TypeOf e.OriginalSource Is SpPoint Then Exit Sub
+                op = e.GetPosition(BackInkCan0)
+                op.X += 11
+                op.Y += 3
+                If bolSpOpen Then
+                    ' Second drag of a three-point shape: its last point follows the pointer.
+                    SpCls.AddPoint(op)
+                Else
+                    ' All points start at the press; the move handler drags point 1 (or the last).
+                    Dim n As Integer = 2
+                    Select Case CuMode
+                        Case opMode.ShpLine : SpCls = New spLine(BackInkCan0)
+                        Case opMode.ShpRectangle : SpCls = New spRectangle(BackInkCan0) : n = 4
+                        Case opMode.ShpEllipse : SpCls = New spEllipse(BackInkCan0) : n = 4
+                        Case opMode.ShpSquare : SpCls = New spSquare(BackInkCan0) : n = 4
+                        Case opMode.ShpCircle : SpCls = New spCircle(BackInkCan0)
+                        Case opMode.ShpCircle2 : SpCls = New spCircle2(BackInkCan0)
+                        Case opMode.ShpCircle3 : SpCls = New spCircle3(BackInkCan0)
+                        Case opMode.ShpTriangle : SpCls = New spTriangle(BackInkCan0)
+                        Case opMode.ShpParallelogram : SpCls = New spParallelogram(BackInkCan0)
+                        Case opMode.ShpRegPolygon : SpCls = New spRegPolygon(BackInkCan0)
+                        Case opMode.ShpCoordinate : SpCls = New spCooidinate(BackInkCan0)
+                    End Select
+                    For i As Integer = 1 To n
+                        SpCls.AddPoint(op)
+                    Next
+                    SpCls.Stroke = New SolidColorBrush(mInkColor)
+                    SpCls.StrokeThickness = mInkW
+                    If LineStyle IsNot Nothing Then SpCls.StrokeDashArray = LineStyle
+                    Shp_HideCtr()
+                    AddspObject(SpCls)
+                End If
+                Shp_CtrlChangeBegin(SpCls, SpCls.pts)
+            Case opMode.Line, opMode.Rect
+                op = Mouse.GetPosition(ActInkCan)
+                op.X += 7
+                op.Y += 7
+                Dim spc As New StylusPointCollection(New Point() {op, op})
+                If CuMode = opMode.Line Then CuStroke = New InkStrokeLine(spc) Else CuStroke = New InkStrokeRect(spc)
+                CuStroke.DrawingAttributes = ActInkCan.DefaultDrawingAttributes.Clone
+                ActInkCan.Strokes.Add(CuStroke)
+            Case opMode.Bezier
+                op = Mouse.GetPosition(ActInkCan)
+                op.X += 7
+                op.Y += 6
+                ' Each press adds a point that the pointer then drags; a double click ends the curve.
+                If e.ClickCount > 1 Then
+                    CuStroke = Nothing
+                    Exit Sub
+                End If
+                If CuStroke IsNot Nothing AndAlso ActInkCan.Strokes.Contains(CuStroke) Then
+                    CuStroke.StylusPoints.Add(New StylusPoint(op.X, op.Y))
+                Else
+                    CuStroke = New Stroke(New StylusPointCollection(New Point() {op, op}), ActInkCan.DefaultDrawingAttributes.Clone)
+                    CuStroke.DrawingAttributes.FitToCurve = True
+                    ActInkCan.Strokes.Add(CuStroke)
+                End If
+            Case opMode.Ellipse
+                op = Mouse.GetPosition(ActInkCan)
+                op.X += 7
+                op.Y += 7
+                CuShape = New Ellipse
+                CuShape.Stroke = New SolidColorBrush(mInkColor)
+                CuShape.StrokeThickness = mInkW
+                ActInkCan.Children.Add(CuShape)
+                InkCanvas.SetLeft(CuShape, op.X)
+                InkCanvas.SetTop(CuShape, op.Y)
+            Case opMode.Move
+                op = Mouse.GetPosition(myDrapCan0)
+            Case opMode.Zoom, opMode.Rotation, opMode.Rotate
+                Select Case ActInkCan.GetType.Name
+                    Case "InkCanImage", "InkCanVideo"
+                        Dim ob As Object = ActInkCan
+                        op = Mouse.GetPosition(myDrapCan0)
+                        mPtCenter = ActInkCan.TranslatePoint(New Point(ActInkCan.ActualWidth / 2, ActInkCan.ActualHeight / 2), myDrapCan0)
+                        mLastScaleLength = Dist2Point(op, mPtCenter)
+                        mLastAngRot = Math.Atan2(op.Y - mPtCenter.Y, op.X - mPtCenter.X) * mRadiansToDegrees
+                        oScx = ob.ScX
+                        oScy = ob.ScY
+                        oAngRot = ob.AngRot
+                    Case Else
+                        Exit Sub
+                End Select
+            Case opMode.EraseObject
+                ' An image or video goes with its ink; on the page's own canvas, the shape hit.
+                If sender IsNot BackInkCan0 Then
+                    myDrapCan0.Children.Remove(sender)
+                    ActInkCan = BackInkCan0
+                ElseIf TypeOf e.OriginalSource Is BaseSp Then
+                    CType(e.OriginalSource, BaseSp).RemoveFromParent()
+                ElseIf TypeOf e.OriginalSource Is Shape AndAlso Not TypeOf e.OriginalSource Is SpPoint Then
+                    BackInkCan0.Children.Remove(e.OriginalSource)
+                End If
+                bolEdited = True
+                Exit Sub
+            Case opMode.Fill
+                VisualTreeHelper.HitTest(ActInkCan, AddressOf FilterCallback, AddressOf ResultCallback, New PointHitTestParameters(e.GetPosition(ActInkCan)))
+                bolEdited = True
+                Exit Sub
+            Case Else
+                Exit Sub
+        End Select
+        bolDrawing = True
+        CType(sender, UIElement).CaptureMouse()
+    End Sub
+
+    ''' <summary>
+    ''' Ends the drag begun by inkCan_PreviewMouseLeftButtonDown: a new text box or shape goes
+    ''' into the undo record (ink strokes are recorded as they are added) and a finished shape
+    ''' shows its handles.
+    ''' </summary>
+    Private Sub inkCan_PreviewMouseLeftButtonUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        If Not bolDrawing Then Exit Sub
+        bolDrawing = False
+        bolEdited = True
+        CType(sender, UIElement).ReleaseMouseCapture()
+        Select Case CuMode
+            Case opMode.Text
+                NewCmdCls.RecImgCan(myDrapCan0, CuTextBox, Canvas.GetLeft(CuTextBox), Canvas.GetTop(CuTextBox))
+                CuTextBox.FocusMe(True)
+            Case opMode.ShpLine, opMode.ShpRectangle, opMode.ShpEllipse, opMode.ShpCircle, opMode.ShpCircle2, opMode.ShpCircle3, opMode.ShpRegPolygon, opMode.ShpCoordinate, opMode.ShpParallelogram, opMode.ShpSquare, opMode.ShpTriangle
+                bolSpOpen = SpCls.PtCount < 3 AndAlso (CuMode = opMode.ShpCircle3 Or CuMode = opMode.ShpTriangle Or CuMode = opMode.ShpParallelogram)
+                Shp_CtrlChangeEnd(SpCls, SpCls.pts)
+                CuSp = SpCls
+                If Not bolSpOpen Then SpCls.ShowCtrlPoint(True)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' A press on a ruler, set square or protractor makes it CurTool; in Move mode the drag then
+    ''' pans the page, in Rotate mode it turns the tool about its transform origin CP.
+    ''' </summary>
+    Private Sub SurveyTool_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        CurTool = sender
+        If CuMode <> opMode.Move And CuMode <> opMode.Rotate Then Exit Sub
+        op = Mouse.GetPosition(myDrapCan0)
+        If CuMode = opMode.Rotate Then op.X += 30 \ 4 : op.Y += 30 \ 4
+        Dim o As Point = CurTool.RenderTransformOrigin
+        CP = New Point(Canvas.GetLeft(CurTool) + o.X * CurTool.ActualWidth, Canvas.GetTop(CurTool) + o.Y * CurTool.ActualHeight)
+        op_pre = New Point(0, 0)
+        bolDrawing = True
+        CType(sender, UIElement).CaptureMouse()
+    End Sub
+
+    Private Sub SurveyTool_PreviewMouseLeftButtonUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        bolDrawing = False
+        CType(sender, UIElement).ReleaseMouseCapture()
     End Sub
 
 End Class

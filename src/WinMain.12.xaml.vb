@@ -95,7 +95,8 @@ Partial Public Class WinMain
 
 #Region "菜单"
     ''' <summary>
-    ''' A menu item that does a toolbar button's job carries that button's name as its Tag.
+    ''' A menu item (or tool-box button) that does a toolbar button's job carries that button's name
+    ''' as its Tag.
     ''' </summary>
     Private Sub MenuItemP_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim cb As CtrlButton = FindName(sender.Tag)
@@ -158,6 +159,9 @@ Partial Public Class WinMain
         tPage.Text = CuPageIndex + 1
     End Sub
 
+    ''' <summary>
+    ''' Tool-box buttons whose Tag is a DoMenuItem tag (clock, ppt).
+    ''' </summary>
     Private Sub ToorbarButton_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         DoMenuItem(sender.Tag)
     End Sub

@@ -1,3 +1,4 @@
+Imports System.Windows.Ink
 Imports UtilApi
 Imports System.Drawing
 Imports System.Drawing.Imaging
@@ -192,5 +193,22 @@ Partial Public Class WinMain
     Public Function SwitchPen(ByVal arg As Object) As Object
         Return Switch2OpMode(CStr(arg))
     End Function
+
+    ''' <summary>
+    ''' The smart pen's result: strokes the analyzer recognised as writing become a text box
+    ''' holding what they were recognised as, where they were written.
+    ''' </summary>
+    Public Sub m_analyzer_ResultsUpated_sync(ByVal analyzer As InkAnalyzer, ByVal status As AnalysisStatus)
+        If Not status.Successful Then Exit Sub
+        Dim sText As String = analyzer.GetRecognizedString()
+        If sText = "" Then Exit Sub
+        Dim strks As StrokeCollection = analyzer.RootNode.Strokes
+        Dim rc As Rect = strks.GetBounds
+        Dim tb As New SerTextbox With {.txt = sText, .strokes = "", .fcolor = mInkColor.ToString, .bcolor = Colors.Transparent.ToString,
+                                       .lft = rc.Left, .top = rc.Top, .tWidth = rc.Width, .tHeight = rc.Height, .fSize = Math.Max(rc.Height * 0.6, 12)}
+        CuPage.GetCtrlTextBox(tb)
+        CuPage.BackInkCan0.Strokes.Remove(strks)
+        analyzer.RemoveStrokes(strks)
+    End Sub
 
 End Class

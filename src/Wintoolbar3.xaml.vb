@@ -12,6 +12,7 @@ Imports System.Drawing
 Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
 Imports Paintshow.Win32Api
+Imports WinToolBarCmd = Paintshow.WinMain ' the command window of the toolbar is the main window
 Partial Public Class WinToolbar3
     Inherits System.Windows.Window
 
@@ -46,6 +47,12 @@ Partial Public Class WinToolbar3
         AddHandler Button0.PreviewMouseLeftButtonDown, AddressOf Button0_PreviewMouseLeftButtonDown
     End Sub
 
+    Private Sub Button0_PreviewMouseLeftButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
+        op = New System.Drawing.Point(CInt(Me.Left), CInt(Me.Top))
+        op1 = System.Windows.Forms.Control.MousePosition
+        bolMove = True
+    End Sub
+
     Private Sub Button0_PreviewMouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Button0.PreviewMouseLeftButtonUp
         Dim op2 As System.Drawing.Point = System.Windows.Forms.Control.MousePosition
         bolMove = False
@@ -71,7 +78,7 @@ Partial Public Class WinToolbar3
         cbMouseLeftButtonUp(CStr(cb.Tag), cb)
     End Sub
     Private Sub cbMouseLeftButtonUp(ByVal cbTag As String, Optional ByVal cb As CtrlButton = Nothing)
-        cbMouseLeftButtonUp(cbTag, Nothing)
+        mCmdWin.cbMouseLeftButtonUp(cbTag, Nothing)
     End Sub
 
     Private Sub cb_MouseLeftButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)

@@ -27,6 +27,36 @@ Namespace System.Windows.Ink
             mStrokes.Clear()
         End Sub
 
+        ' Nothing is recognised here, so the recognised text is always empty.
+        Public Function GetRecognizedString() As String
+            Return ""
+        End Function
+
+        ' The root of the analysis holds every stroke given so far.
+        Public ReadOnly Property RootNode As ContextNode
+            Get
+                Return New ContextNode(mStrokes)
+            End Get
+        End Property
+
+        Public Sub RemoveStrokes(ByVal strokes As StrokeCollection)
+            For Each s As Stroke In strokes
+                mStrokes.Remove(s)
+            Next
+        End Sub
+
+    End Class
+
+    Public Class ContextNode
+
+        Public ReadOnly Strokes As New StrokeCollection
+
+        Public Sub New(ByVal strokeList As ArrayList)
+            For Each s As Stroke In strokeList
+                Strokes.Add(s)
+            Next
+        End Sub
+
     End Class
 
     Public Class AnalysisStatus
