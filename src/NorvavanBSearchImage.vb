@@ -364,9 +364,9 @@ Public Class NorvavanBSearchImage
         End If
 
         keySelectFailureThreshold = 0
-        ' The number of random tries is keyCount Mod 10, e.g. 12 keys give 2 tries. When no try
-        ' hits a usable key the result stays empty and MakeRequest counts a failed attempt.
-        keySelectFailureMaxCount = CByte(keyCount Mod 10)
+        ' The number of random tries is keyCount, at most 10. When no try hits a usable key the
+        ' result stays empty and MakeRequest counts a failed attempt.
+        keySelectFailureMaxCount = CByte(Math.Min(keyCount, 10))
         While (keySelectFailureThreshold < keySelectFailureMaxCount)
             keySelectFailureThreshold += 1
             Dim random As System.Random = New System.Random()
