@@ -13,11 +13,16 @@ Public Class InkCanVideo
     Private mPlayer As New MediaPlayer
     Private mVideo As New VideoDrawing
     Private mHost As Pscs.DragCanvas
+    Private mScale As New ScaleTransform
+    Private mRotate As New RotateTransform
 
     Public Sub New(ByVal fname As String, ByVal host As Pscs.DragCanvas)
         Me.Fname = fname
         mHost = host
         Width = NatW : Height = NatH
+        ' The page zooms and rotates the video about its centre, as it does a picture.
+        RenderTransformOrigin = New Point(0.5, 0.5)
+        RenderTransform = New TransformGroup With {.Children = New TransformCollection({mScale, mRotate})}
         mVideo.Player = mPlayer
         mVideo.Rect = New Rect(0, 0, NatW, NatH)
         Background = New DrawingBrush(mVideo)
@@ -25,6 +30,33 @@ Public Class InkCanVideo
         mPlayer.Open(New Uri(IO.Path.GetFullPath(fname)))
         mPlayer.Play()
     End Sub
+
+    Public Property ScX As Double
+        Get
+            Return mScale.ScaleX
+        End Get
+        Set(ByVal value As Double)
+            mScale.ScaleX = value
+        End Set
+    End Property
+
+    Public Property ScY As Double
+        Get
+            Return mScale.ScaleY
+        End Get
+        Set(ByVal value As Double)
+            mScale.ScaleY = value
+        End Set
+    End Property
+
+    Public Property AngRot As Double
+        Get
+            Return mRotate.Angle
+        End Get
+        Set(ByVal value As Double)
+            mRotate.Angle = value
+        End Set
+    End Property
 
     Private Sub Player_MediaOpened(ByVal sender As Object, ByVal e As EventArgs)
         If mPlayer.NaturalVideoWidth = 0 Then Exit Sub

@@ -133,7 +133,7 @@ Partial Public Class WinMain
                     s.p1 = sp.Pt(0)
                     s.p2 = sp.Pt(1)
                     s.p3 = sp.Pt(2)
-                    s.p3 = sp.Pt(3)
+                    s.p4 = sp.Pt(3)
                     s.stk = CType(sp.Stroke, SolidColorBrush).Color.ToString
                     s.dashArray = sp.StrokeDashArray.ToString
                     s.thick = sp.StrokeThickness
@@ -527,11 +527,11 @@ Partial Public Class WinMain
         Dim ext = Path.Substring(Path.LastIndexOf(".") + 1).ToLower
         Select Case ext
             Case "jpg"
-                ExportImage(CuPage, Path, "jpg")
+                ExportImage(CuPage.myDrapCan0, Path, "jpg")
             Case "png"
-                ExportImage(CuPage, Path, "png")
+                ExportImage(CuPage.myDrapCan0, Path, "png")
             Case "bmp"
-                ExportImage(CuPage, Path, "bmp")
+                ExportImage(CuPage.myDrapCan0, Path, "bmp")
             Case "isf"
                 ' ISF covers only the active ink canvas. With none active, nothing is written.
                 If CuPage.ActInkCan IsNot Nothing Then

@@ -54,6 +54,7 @@ Public Class MixToorbar
             Case "back"
                 RaiseEvent Back()
             Case "annotate"
+                RaiseEvent OfficeAnnote()
                 RaiseEvent Annotate()
             Case "white"
                 RaiseEvent NewWhite()
@@ -210,7 +211,7 @@ Public Class MixToorbar
     Private Sub MenuItem_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
         Dim mnu As System.Windows.Controls.MenuItem = sender
 
-        ' Tool names go out in lower case, for example "screencut".
+        ' Tool names go out in lower case, for example "scrcut".
         RaiseEvent RunTool(mnu.Tag.ToString.ToLower)
 
     End Sub

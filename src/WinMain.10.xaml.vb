@@ -190,11 +190,11 @@ Partial Public Class WinMain
     ''' <summary>
     ''' Dragging the bar is suspended over its buttons so a click is not taken as a move.
     ''' </summary>
-    Private Sub ButVideo_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles butPre.MouseEnter, butVideoPlay.MouseEnter, butExitVideo.MouseEnter
+    Private Sub ButVideo_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles butVideoPlay.MouseEnter, butExitVideo.MouseEnter
         DragCanvas.SetCanBeDragged(CanVideo, False)
     End Sub
 
-    Private Sub ButVideo_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles butPre.MouseLeave, butVideoPlay.MouseLeave, butExitVideo.MouseLeave
+    Private Sub ButVideo_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles butVideoPlay.MouseLeave, butExitVideo.MouseLeave
         DragCanvas.SetCanBeDragged(CanVideo, True)
     End Sub
 
@@ -407,6 +407,7 @@ Partial Public Class WinMain
     ''' above it.
     ''' </summary>
     Private Sub MixTB_Annotate() Handles MixTB.Annotate
+        If mIsOfficeAnnoting Then Exit Sub
         Me.Visibility = Windows.Visibility.Visible
         Me.MyFrame1.Visibility = Windows.Visibility.Visible
         AddVisualToLB(NewPage(BgMode.bgImageS))
@@ -425,6 +426,7 @@ Partial Public Class WinMain
     End Sub
 
     Private Sub TixTB_Back() Handles MixTB.Back
+        If mIsOfficeAnnoting Then StopOfficeAnnote()
         If Not CuPage Is Nothing Then
             CuPage.IsAnnotating = False
         End If
@@ -508,6 +510,7 @@ Partial Public Class WinMain
     End Sub
 
     Private Sub TixTB_ReAnnotate() Handles MixTB.ReAnnotate
+        If mIsOfficeAnnoting Then InsertOfficeAnnote2File() : Exit Sub
         If Not CuPage Is Nothing Then
             CuPage.IsAnnotating = True
         End If
@@ -558,7 +561,7 @@ Partial Public Class WinMain
         Me.MyFrame1.Visibility = Windows.Visibility.Visible
         IsHighlighter = isHL
         inkColor = mInkColor
-        cbcolor.ContextMenu.Items(cbcolor.ContextMenu.Items.Count - 1) = isHL
+        cbcolor.ContextMenu.Items(cbcolor.ContextMenu.Items.Count - 1).IsChecked = isHL
     End Sub
 
     Private Sub TixTB_RunTool(ByVal ToolSign As String) Handles MixTB.RunTool

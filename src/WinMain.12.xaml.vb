@@ -37,6 +37,8 @@ Partial Public Class WinMain
         mOfficeAnnote = New COfficeFileAnnote
         MixTB = New MixToorbar
         MixTB.MainWin = Me
+        MiniBar = New WinToolbar3 With {.CmdWin = Me}
+        My.Computer.FileSystem.CreateDirectory(My.Application.Info.DirectoryPath & "\cache")
 
         GetInitOption()
         CanPages.Visibility = IIf(bolDispPageNum, Visibility.Visible, Visibility.Collapsed)

@@ -15,7 +15,7 @@ Partial Public Class WinMain
 
     ''' <summary>
     ''' The tool dispatcher: turns a toolbar, menu, mini toolbar or pen-hardware tag into its
-    ''' action. Tags are matched in lower case; a tag that names no action is left alone.
+    ''' action. Tags are matched in lower case; the menu's tags go on to DoMenuItem.
     ''' </summary>
     Public Sub cbMouseLeftButtonUp(ByVal cbTag As String, ByVal sender As Object)
         Select Case cbTag.ToLower
@@ -80,10 +80,24 @@ Partial Public Class WinMain
                 ImportFiles()
 
             Case "windows"
-                ' The board hides behind the floating toolbar.
-                MixTB.Show()
-                MixTB.Topmost = True
-                MixTB_windows()
+                ' The board hides behind the floating toolbar, or behind the mini toolbar when
+                ' that is the chosen toolbar type; from the mini toolbar it comes back.
+                If isMiniToolBar <> 1 Then
+                    MixTB.Show()
+                    MixTB.Topmost = True
+                    MixTB_windows()
+                ElseIf IsVisible Then
+                    DoMenuItem("minibar")
+                Else
+                    Show()
+                    MiniBar.Hide()
+                End If
+            Case "pageidx"
+                IsShowPageIdx = Not IsShowPageIdx
+                miShowIdx.IsChecked = IsShowPageIdx
+                DoMenuItem("pageidx")
+            Case "pageup"
+                CuPage.PageUp("Up")
 
             Case "modewhite"
                 ChangeBackMode(BgMode.BgWhite)
@@ -97,6 +111,13 @@ Partial Public Class WinMain
             Case "modetranpr_semi"
                 ChangeBackMode(BgMode.BgTransp_semi)
                 setModeImg(BgMode.BgTransp_semi)
+            Case Else
+                ' A colour tag (#AARRGGBB) picks the pen colour; other tags are menu actions.
+                If cbTag.StartsWith("#") Then
+                    inkColor = System.Windows.Media.ColorConverter.ConvertFromString(cbTag)
+                Else
+                    DoMenuItem(cbTag)
+                End If
         End Select
     End Sub
 
@@ -209,6 +230,15 @@ Partial Public Class WinMain
         CuPage.GetCtrlTextBox(tb)
         CuPage.BackInkCan0.Strokes.Remove(strks)
         analyzer.RemoveStrokes(strks)
+    End Sub
+
+    ''' <summary>
+    ''' The mini toolbar's Annotate over a running Office document turns the board into a
+    ''' transparent annotation layer on it; Re-annotate writes the strokes into the document and
+    ''' Back ends the annotation.
+    ''' </summary>
+    Private Sub MixTB_OfficeAnnote() Handles MixTB.OfficeAnnote
+        If mOfficeAnnote.DetectOfficeFileExistedState Then StartOfficeAnnote()
     End Sub
 
 End Class

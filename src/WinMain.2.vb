@@ -59,7 +59,7 @@ Partial Public Class WinMain
             EditType = tFileName.Substring(tFileName.LastIndexOf(".") + 1).ToLower ' La Ext
 
             Select Case EditType
-                Case "pts", "vns" ' tệp chương trình riêng
+                Case "pts", "vns", "abu", "eps" ' tệp chương trình riêng
                     Try
                         frmx.Topmost = True
                         frmx.Show()
@@ -169,7 +169,7 @@ Partial Public Class WinMain
                                 Dim op02 = Canvas.GetTop(newImage)
                                 Canvas.SetLeft(newImage, CuPage.BeginOP.X + op01)
                                 Canvas.SetTop(newImage, CuPage.BeginOP.Y + op02)
-                                CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op02, CuPage.BeginOP.Y + op02)
+                                CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op01, CuPage.BeginOP.Y + op02)
                             End If
                         Next i
 
@@ -263,7 +263,7 @@ Partial Public Class WinMain
                                 Dim op02 = Canvas.GetTop(newImage)
                                 Canvas.SetLeft(newImage, CuPage.BeginOP.X + op01)
                                 Canvas.SetTop(newImage, CuPage.BeginOP.Y + op02)
-                                CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op02, CuPage.BeginOP.Y + op02)
+                                CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op01, CuPage.BeginOP.Y + op02)
 
                             End If
 
@@ -330,7 +330,7 @@ Partial Public Class WinMain
                             Dim op02 = Canvas.GetTop(newImage)
                             Canvas.SetLeft(newImage, CuPage.BeginOP.X + op01)
                             Canvas.SetTop(newImage, CuPage.BeginOP.Y + op02)
-                            CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op02, CuPage.BeginOP.Y + op02)
+                            CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op01, CuPage.BeginOP.Y + op02)
                         Next
 
                         ShowFirstPage()
@@ -395,7 +395,7 @@ Partial Public Class WinMain
                             Dim op02 = Canvas.GetTop(newImage)
                             Canvas.SetLeft(newImage, CuPage.BeginOP.X + op01)
                             Canvas.SetTop(newImage, CuPage.BeginOP.Y + op02)
-                            CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op02, CuPage.BeginOP.Y + op02)
+                            CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, newImage, CuPage.BeginOP.X + op01, CuPage.BeginOP.Y + op02)
                         Next
                         ShowFirstPage()
 

@@ -249,7 +249,7 @@ Partial Public Class WinMain
                     CuPage.Printshow()
 
                 Case "printall"
-                    CuPage.Print()
+                    PrintAll()
 
                 Case "repair"
                     miRepair.IsChecked = True

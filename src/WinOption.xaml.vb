@@ -24,6 +24,11 @@ Partial Public Class WinOption
         TreeView1.Items.Add(ti)
         ti.IsSelected = True
         ti = New TreeViewItem
+        ti.Header = "Toolbar Type"
+        ti.Tag = "ToolbarType"
+        AddHandler ti.MouseUp, AddressOf ti_Click
+        TreeView1.Items.Add(ti)
+        ti = New TreeViewItem
         ti.Header = "Toolbar Opacity"
         ti.Tag = "ToolbarOpacity"
         AddHandler ti.MouseUp, AddressOf ti_Click

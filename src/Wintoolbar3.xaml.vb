@@ -17,6 +17,7 @@ Partial Public Class WinToolbar3
     Inherits System.Windows.Window
 
     Friend mCmdWin As WinToolBarCmd
+    Friend ThumbWin As New ToolWin
     Public Property CmdWin() As WinToolBarCmd
         Get
             Return mCmdWin
@@ -28,6 +29,8 @@ Partial Public Class WinToolbar3
     Private Sub WinToolbar3_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' Set CmdWin before the window loads, or the pen-width control receives Nothing.
         Me.cbInkW.CmdWin = mCmdWin
+        ThumbWin.Owner = Me
+        ThumbWin.Show()
         cbMouseLeftButtonUp("new")
     End Sub
 
