@@ -35,6 +35,7 @@ Partial Public Class WinMain
         AddHandler tmClock.Elapsed, AddressOf tm_SetClock
         mMism = New CMouseDrivedStateMachine
         mOfficeAnnote = New COfficeFileAnnote
+        m_analyzer = New InkAnalyzer '智能笔; EndMe disposes it
         MixTB = New MixToorbar
         MixTB.MainWin = Me
         MiniBar = New WinToolbar3 With {.CmdWin = Me}

@@ -225,9 +225,13 @@ Partial Public Class WinMain
         If sText = "" Then Exit Sub
         Dim strks As StrokeCollection = analyzer.RootNode.Strokes
         Dim rc As Rect = strks.GetBounds
-        Dim tb As New SerTextbox With {.txt = sText, .strokes = "", .fcolor = mInkColor.ToString, .bcolor = Colors.Transparent.ToString,
-                                       .lft = rc.Left, .top = rc.Top, .tWidth = rc.Width, .tHeight = rc.Height, .fSize = Math.Max(rc.Height * 0.6, 12)}
-        CuPage.GetCtrlTextBox(tb)
+        Dim pt As Windows.Point = CuPage.BackInkCan0.TranslatePoint(rc.TopLeft, CuPage.myDrapCan0)
+        Dim tb As New SerTextbox With {.txt = sText, .strokes = "NoStrokes", .fcolor = mInkColor.ToString, .bcolor = Colors.Transparent.ToString,
+                                       .tWidth = rc.Width, .tHeight = rc.Height, .fSize = Math.Max(rc.Height * 0.6, 12)}
+        Dim ctb As CtrlTextBox = CuPage.GetCtrlTextBox(tb)
+        CuPage.myDrapCan0.Children.Add(ctb)
+        Canvas.SetLeft(ctb, pt.X)
+        Canvas.SetTop(ctb, pt.Y)
         CuPage.BackInkCan0.Strokes.Remove(strks)
         analyzer.RemoveStrokes(strks)
     End Sub
