@@ -14,6 +14,7 @@ Public Class PageMaskH
         Content = CanMask
         CanMask.Background = Brushes.Transparent
         CanMask.Children.Add(RectCurtain)
+        Canvas.SetLeft(RectCurtain, 0)
         AddHandler CanMask.SizeChanged, Sub() FitCurtain()
         AddHandler RectCurtain.MouseLeftButtonDown, AddressOf Curtain_MouseLeftButtonDown
         AddHandler RectCurtain.MouseMove, AddressOf Curtain_MouseMove
@@ -46,7 +47,6 @@ Public Class PageMaskH
     End Sub
 
     Private Sub Mask_MouseRightButtonUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
-        Dim fr As Frame = TryCast(Parent, Frame)
-        If fr IsNot Nothing Then fr.Visibility = Visibility.Collapsed
+        Visibility = Visibility.Collapsed
     End Sub
 End Class

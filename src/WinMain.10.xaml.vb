@@ -407,9 +407,9 @@ Partial Public Class WinMain
     ''' above it.
     ''' </summary>
     Private Sub MixTB_Annotate() Handles MixTB.Annotate
-        If mIsOfficeAnnoting Then Exit Sub
         Me.Visibility = Windows.Visibility.Visible
         Me.MyFrame1.Visibility = Windows.Visibility.Visible
+        If mIsOfficeAnnoting Then Exit Sub
         AddVisualToLB(NewPage(BgMode.bgImageS))
         If Not CuPage Is Nothing Then
             CuPage.IsAnnotating = True

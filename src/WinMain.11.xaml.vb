@@ -235,6 +235,7 @@ Partial Public Class WinMain
                             ' Code 12 is code 11 plus IsHighlighter = True, which is set after the
                             ' switch to Pen.
                             IsHighlighter = True
+                            inkColor = mInkColor
                             Me.Activate()
                         Case 4 '空白
                             Visibility = Windows.Visibility.Visible

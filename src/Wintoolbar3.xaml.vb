@@ -17,7 +17,7 @@ Partial Public Class WinToolbar3
     Inherits System.Windows.Window
 
     Friend mCmdWin As WinToolBarCmd
-    Friend ThumbWin As New ToolWin
+    Public ThumbWin As New ToolWin
     Public Property CmdWin() As WinToolBarCmd
         Get
             Return mCmdWin
@@ -32,6 +32,12 @@ Partial Public Class WinToolbar3
         ThumbWin.Owner = Me
         ThumbWin.Show()
         cbMouseLeftButtonUp("new")
+    End Sub
+
+    ' Closing only hides the bar, and the board comes back, as the bar's Windows button does.
+    Private Sub WinToolbar3_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        e.Cancel = True
+        cbMouseLeftButtonUp("windows")
     End Sub
 
     ''' <summary>
