@@ -200,6 +200,7 @@ Partial Public Class CtrlButton
         Set(ByVal value As String)
             mIcojpg = value
             ImageSrc = New BitmapImage(New Uri("pack://application:,,,/Image/" & value.Split(":"c)(3)))
+            ImageSrcUnEnable = ImageSrc
         End Set
     End Property
 

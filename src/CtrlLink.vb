@@ -2,7 +2,7 @@
 ''' A link on the page, made by PageNormal.InsertLink from the Link dialog and by file load.
 ''' LinkType says what LinkFile holds: "web" an address and "file" a path (both opened with
 ''' Process.Start), "page" a page number as the dialog lists it (1 = the first page), shown
-''' through WMain.ShowPage. The link shows TitleText, or LinkFile when there is no title.
+''' through WMain's thumbnail list, which shows the page. The link shows TitleText, or LinkFile when there is no title.
 ''' </summary>
 Public Class CtrlLink
     Inherits UserControl
@@ -50,7 +50,7 @@ Public Class CtrlLink
         Try
             Select Case LinkType
                 Case "page"
-                    WMain.ShowPage(CShort(mLinkFile) - 1)
+                    WMain.LBPageShot.SelectedIndex = CShort(mLinkFile) - 1
                 Case Else
                     Process.Start(mLinkFile)
             End Select

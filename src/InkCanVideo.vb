@@ -58,6 +58,11 @@ Public Class InkCanVideo
         End Set
     End Property
 
+    Public Sub CloseVedio()
+        mPlayer.Stop()
+        mPlayer.Close()
+    End Sub
+
     Private Sub Player_MediaOpened(ByVal sender As Object, ByVal e As EventArgs)
         If mPlayer.NaturalVideoWidth = 0 Then Exit Sub
         Dim k As Double = 1

@@ -399,9 +399,7 @@ Partial Public Class WinMain
                     Dim WangCan As CtrlMp3 = obj
                     Dim sp As SerMp3 = New SerMp3
                     sp.LinkFile = WangCan.Fname
-                    ' FileMode.Open without a FileAccess opens for read and write, so a read-only
-                    ' file fails here, while the video branches open with read access only.
-                    Dim fls As FileStream = New FileStream(WangCan.Fname, FileMode.Open)
+                    Dim fls As FileStream = New FileStream(WangCan.Fname, FileMode.Open, FileAccess.Read)
                     Dim bt(fls.Length) As Byte
                     fls.Read(bt, 0, bt.Length)
                     fls.Close()
@@ -414,7 +412,7 @@ Partial Public Class WinMain
                     Dim WangCan As CTRLMP3New = obj
                     Dim sp As SerNewMp3 = New SerNewMp3
                     sp.LinkFile = WangCan.Fname
-                    Dim fls As FileStream = New FileStream(WangCan.Fname, FileMode.Open)
+                    Dim fls As FileStream = New FileStream(WangCan.Fname, FileMode.Open, FileAccess.Read)
                     Dim bt(fls.Length) As Byte
                     fls.Read(bt, 0, bt.Length)
                     fls.Close()
@@ -527,11 +525,11 @@ Partial Public Class WinMain
         Dim ext = Path.Substring(Path.LastIndexOf(".") + 1).ToLower
         Select Case ext
             Case "jpg"
-                ExportImage(CuPage.myDrapCan0, Path, "jpg")
+                ExportImage(CType(CuPage, FrameworkElement), Path, "jpg")
             Case "png"
-                ExportImage(CuPage.myDrapCan0, Path, "png")
+                ExportImage(CType(CuPage, FrameworkElement), Path, "png")
             Case "bmp"
-                ExportImage(CuPage.myDrapCan0, Path, "bmp")
+                ExportImage(CType(CuPage, FrameworkElement), Path, "bmp")
             Case "isf"
                 ' ISF covers only the active ink canvas. With none active, nothing is written.
                 If CuPage.ActInkCan IsNot Nothing Then
@@ -583,7 +581,7 @@ Partial Public Class WinMain
     ''' Writes the current page to a user-chosen file. Unlike the public overload, there is no
     ''' fallback when ActualWidth or ActualHeight is 0.
     ''' </summary>
-    Private Sub ExportImage(Can As Canvas, fn As String, imgtye As String)
+    Private Sub ExportImage(Can As FrameworkElement, fn As String, imgtye As String)
         Dim fs As FileStream = New FileStream(fn, FileMode.Create)
         Dim intX As Int16
         Dim intY As Int16

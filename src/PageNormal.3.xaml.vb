@@ -207,8 +207,8 @@ Partial Public Class PageNormal
         Dim tmpLeft = (ScrW - MyInkCan.WWidth) / 2
         Dim tmpTop = (ScrH - MyInkCan.HHeight) / 2
 
-        InkCanvas.SetLeft(MyInkCan, tmpLeft)
-        InkCanvas.SetTop(MyInkCan, tmpTop)
+        Canvas.SetLeft(MyInkCan, tmpLeft)
+        Canvas.SetTop(MyInkCan, tmpTop)
 
         DragCanvas.SetCanBeDragged(MyInkCan, True)
 
@@ -246,8 +246,8 @@ Partial Public Class PageNormal
         Dim tmpLeft = (ScrW - MyInkCan.WWidth) / 2
         Dim tmpTop = (ScrH - MyInkCan.HHeight) / 2
 
-        InkCanvas.SetLeft(MyInkCan, tmpLeft)
-        InkCanvas.SetTop(MyInkCan, tmpTop)
+        Canvas.SetLeft(MyInkCan, tmpLeft)
+        Canvas.SetTop(MyInkCan, tmpTop)
 
         DragCanvas.SetCanBeDragged(MyInkCan, True)
 
@@ -334,8 +334,8 @@ Partial Public Class PageNormal
 
                 ' Layers loaded from a list keep their stored position instead of being centered,
                 ' and they do not become ActInkCan.
-                InkCanvas.SetLeft(mIk, sc.lft)
-                InkCanvas.SetTop(mIk, sc.top)
+                Canvas.SetLeft(mIk, sc.lft)
+                Canvas.SetTop(mIk, sc.top)
 
                 DragCanvas.SetCanBeDragged(mIk, True)
 
@@ -388,8 +388,8 @@ Partial Public Class PageNormal
         Dim tmpTop = (ScrH - mIk.HHeight) / 2
 
 
-        InkCanvas.SetLeft(mIk, tmpLeft)
-        InkCanvas.SetTop(mIk, tmpTop)
+        Canvas.SetLeft(mIk, tmpLeft)
+        Canvas.SetTop(mIk, tmpTop)
 
         DragCanvas.SetCanBeDragged(mIk, True)
 

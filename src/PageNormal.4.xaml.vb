@@ -274,6 +274,7 @@ Partial Public Class PageNormal
         CuNewSound = NewCuNewSound
     End Sub
     Private Sub Ctb_PreviewMouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs)
+        If CuMode <> opMode.Arrow Then Exit Sub
         Try
             Dim ctb As CtrlTextBox
             ctb = CType(sender, CtrlTextBox)

@@ -242,6 +242,7 @@ Partial Public Class PageNormal
                 AddHandler rdo.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
                 AddHandler rdo.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
         End Select
+        If CurTool IsNot Nothing Then Pscs.DragCanvas.SetCanBeDragged(CurTool, CuMode = opMode.Arrow)
     End Sub
     '工具区域的鼠标事件
     Private Sub SurveyTool_PreviewMouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs)

@@ -315,7 +315,7 @@ Partial Public Class PageNormal
             If Not Me.ActInkCan Is Nothing Then
                 Me.ActInkCan.DefaultDrawingAttributes.Color = Me.mInkColor
                 ' The highlighter setting reaches only the active canvas, not BackInkCan0.
-                Me.ActInkCan.DefaultDrawingAttributes.IsHighlighter = Me.MWin.IsHighlighter
+                Me.ActInkCan.DefaultDrawingAttributes.IsHighlighter = Me.MWin.IsHighlighter Or Me.CuMode = opMode.PenHL
 
             End If
 
@@ -425,9 +425,9 @@ Partial Public Class PageNormal
         Me.Width = ScrW
         Me.Height = ScrH
         Me.IsShowed = False
-        ' The handler is attached to the current Strokes collection; if BackInkCan0.Strokes is
-        ' later replaced, the new collection is not watched.
+        ' The handler follows the Strokes collection when a loaded page replaces it.
         AddHandler Me.BackInkCan0.Strokes.StrokesChanged, AddressOf Strokes_StrokesChanged
+        AddHandler Me.BackInkCan0.StrokesReplaced, Sub(s, ev) AddHandler ev.NewStrokes.StrokesChanged, AddressOf Strokes_StrokesChanged
     End Sub
 
     Public Sub PageClearVideo()
@@ -439,6 +439,8 @@ Partial Public Class PageNormal
                 CType(c, CtrlFlash).CloseVedio()
             ElseIf TypeOf c Is PlayerElment Then
                 CType(c, PlayerElment).CloseVedio()
+            ElseIf TypeOf c Is InkCanVideo Then
+                CType(c, InkCanVideo).CloseVedio()
 
             End If
         Next
@@ -563,6 +565,7 @@ Partial Public Class PageNormal
             Select Case ob.GetType.Name
                 Case "InkCanvas", "InkCanImage", "InkCanVideo"
                     CType(ob, InkCanvas).EditingMode = InkCanvasEditingMode.None
+                    CType(ob, InkCanvas).DefaultDrawingAttributes.IsHighlighter = MWin.IsHighlighter Or mode = opMode.PenHL
                     DragCanvas.SetCanBeDragged(ob, False)
                 Case "CtrlTriangle45", "CtrlTriangle30", "CtrlAngle", "CtrlRuler", "CtrlHorizonRuler"
                     DragCanvas.SetCanBeDragged(ob, mode = opMode.Arrow)
@@ -621,6 +624,23 @@ Partial Public Class PageNormal
     ''' <summary>
     ''' A text box of a saved page, as it was saved; the caller places it.
     ''' </summary>
+    ''' <summary>
+    ''' The object eraser on the page's other controls (text boxes, players, sounds, links, XPS,
+    ''' survey tools): the one clicked is removed. Ink layers erase through their own handler.
+    ''' </summary>
+    Private Sub myDrapCan0_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        If CuMode <> opMode.EraseObject Then Exit Sub
+        For Each ob As UIElement In myDrapCan0.Children
+            If ob.IsMouseOver AndAlso Not TypeOf ob Is InkCanvas AndAlso ob IsNot visualHost Then
+                If TypeOf ob Is CTRLMP3New Then CType(ob, CTRLMP3New).CloseVedio()
+                myDrapCan0.Children.Remove(ob)
+                bolEdited = True
+                e.Handled = True
+                Exit For
+            End If
+        Next
+    End Sub
+
     Public Function GetCtrlTextBox(ByVal SerCtrtb As SerTextbox) As CtrlTextBox
         Dim ctb As CtrlTextBox = NewCtrlTextBox()
         ctb.TB1.Text = SerCtrtb.txt
@@ -638,6 +658,7 @@ Partial Public Class PageNormal
 
     Private Function NewCtrlTextBox() As CtrlTextBox
         Dim ctb As New CtrlTextBox
+        DragCanvas.SetCanBeDragged(ctb, False)
         AddHandler ctb.PreviewMouseMove, AddressOf Ctb_PreviewMouseMove
         AddHandler ctb.GotFocus, AddressOf Ctb_GotFocus
         AddHandler ctb.LostFocus, AddressOf Ctb_LostFocus
@@ -784,6 +805,7 @@ Partial Public Class PageNormal
             Case opMode.EraseObject
                 ' An image or video goes with its ink; on the page's own canvas, the shape hit.
                 If sender IsNot BackInkCan0 Then
+                    If TypeOf sender Is InkCanVideo Then CType(sender, InkCanVideo).CloseVedio()
                     myDrapCan0.Children.Remove(sender)
                     ActInkCan = BackInkCan0
                 ElseIf TypeOf e.OriginalSource Is BaseSp Then

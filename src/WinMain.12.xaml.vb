@@ -107,8 +107,8 @@ Partial Public Class WinMain
     End Sub
 
     ''' <summary>
-    ''' Keep in memory: a copy of all pages. Restore from memory: the copy becomes the document,
-    ''' and a new copy is kept, so the same state can be restored again.
+    ''' Keep in memory: a copy of all pages, kept as a document file keeps them. Restore from
+    ''' memory: the pages are built again from that copy, which stays for the next restore.
     ''' </summary>
     Private Sub MenuItemD_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Try
@@ -119,11 +119,13 @@ Partial Public Class WinMain
                     pg.PageClearVideo()
                 Next
                 ClearLBPageShot()
-                ArrPages = mKeptPages
-                mKeptPages = ArrPagesClone()
-                For Each pg As PageNormal In ArrPages
-                    pg.MWin = Me
-                    AddVisualToLB(pg)
+                ArrPages = New ArrayList
+                CuPageIndex = 0
+                iPageNumber = 0
+                For Each pl As ArrayList In mKeptPages
+                    RestorePage(pl)
+                    CuPageIndex += 1
+                    iPageNumber += 1
                 Next
                 ShowFirstPage()
             End If

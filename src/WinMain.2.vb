@@ -53,6 +53,8 @@ Partial Public Class WinMain
             If My.Computer.FileSystem.FileExists(tFileName) = False Then Exit Sub
             Dim EditType As String
             Dim frmx As New WinMsgTip
+            ' The open document comes back when the file cannot be opened.
+            Dim oldPages As ArrayList = ArrPages
 
             frmx.LabTip = OpenDocMessage
 
@@ -99,6 +101,7 @@ Partial Public Class WinMain
                         MyFrame1.Visibility = Windows.Visibility.Visible
                         SetCtrlBEnable()
                     Catch ex As System.Exception
+                        KeepPages(oldPages)
                         ' lỗi nhập tức là tệp bị sử dụng hoặc hỏng
                         System.Windows.MessageBox.Show(ex.ToString.Replace("Paintshow", OemInfo.AppTitle), "Error", MessageBoxButton.OK)
                     Finally
@@ -181,6 +184,7 @@ Partial Public Class WinMain
                         SetCtrlBEnable()
 
                     Catch ex As System.Exception
+                        KeepPages(oldPages)
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK)
                     Finally
@@ -273,6 +277,7 @@ Partial Public Class WinMain
 
                         SetCtrlBEnable()
                     Catch ex As System.Exception
+                        KeepPages(oldPages)
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(RES("AdobeAcrobat") + " ！")
                     Finally
@@ -338,6 +343,7 @@ Partial Public Class WinMain
 
                         SetCtrlBEnable()
                     Catch ex As System.Exception
+                        KeepPages(oldPages)
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK)
                     Finally
@@ -360,7 +366,7 @@ Partial Public Class WinMain
                         ClearLBPageShot()
                         Dim h As IntPtr = (New WindowInteropHelper(Me)).Handle
                         Dim imgs() As System.Drawing.Bitmap = ConvertToImage.ConvertWordToImageWithClipBoard(tFileName, ScrW, ScrH, h)
-                        If imgs.Length = 0 Then Exit Sub
+                        If imgs.Length = 0 Then KeepPages(oldPages) : Exit Sub
                         For i As Integer = 0 To imgs.Length - 1
                             Dim newPg As New PageNormal
 
@@ -402,6 +408,7 @@ Partial Public Class WinMain
 
                         SetCtrlBEnable()
                     Catch ex As System.Exception
+                        KeepPages(oldPages)
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK)
                     Finally
@@ -414,5 +421,15 @@ Partial Public Class WinMain
 
         End Try
 
+    End Sub
+
+    Private Sub KeepPages(ByVal oldPages As ArrayList)
+        If ArrPages.Count > 0 Then Exit Sub
+        ArrPages = oldPages
+        ClearLBPageShot()
+        For Each pg As PageNormal In ArrPages
+            AddVisualToLB(pg)
+        Next
+        ShowFirstPage()
     End Sub
 End Class ' WinMain

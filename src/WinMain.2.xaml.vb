@@ -322,10 +322,12 @@ Partial Public Class WinMain
                     setBackPicture("")
                 Case "magnifier"
                     SetOpMode(opMode.Magnifier)
+                    SldZoom.Tag = "zoom" : grpZoom.Header = RES("ZoomOutIn")
                     ' CanExit is shown so the user can leave the magnifier or spotlight mode.
                     CanExit.Visibility = Windows.Visibility.Visible
                 Case "spotlight"
                     SetOpMode(opMode.Spotlight)
+                    SldZoom.Tag = "light" : grpZoom.Header = RES("Brightness")
                     CanExit.Visibility = Windows.Visibility.Visible
                 Case "scrcut"
                     Me.Visibility = Windows.Visibility.Hidden

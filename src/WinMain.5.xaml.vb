@@ -63,17 +63,18 @@ Partial Public Class WinMain
             pagemode = arList.Item(1)
 
             PageLoaded = arList.Item(2)
-            ' In the two picture modes, item 2 must be a SerImage; any other object makes CType
-            ' throw. In every other mode item 2 may be Nothing or a SerImage, and the image is
+            ' In the picture and image modes, item 2 must be a SerImage; any other object makes
+            ' CType throw. In every other mode item 2 may be Nothing or a SerImage, and the image is
             ' only kept in CuBackImgS.
             Select Case pagemode
-                Case ModMain.BgMode.Picture, ModMain.BgMode.PictureNoChangeAble
+                Case ModMain.BgMode.Picture, ModMain.BgMode.PictureNoChangeAble, ModMain.BgMode.BgImage, ModMain.BgMode.bgImageS
                     Dim bg_Pic As SerImage
                     bg_Pic = CType(PageLoaded, SerImage)
 
                     Dim img As BitmapImage
                     img = PublicCls.Bitmap2BitmapImage(bg_Pic.img, "jpg")
                     cupage.setBackPicture(img)
+                    cupage.mBgMode = pagemode
                 Case Else
                     If Not PageLoaded Is Nothing AndAlso PageLoaded.GetType.Name = "SerImage" Then
                         Dim MsImage As SerImage = DirectCast(PageLoaded, SerImage)
@@ -83,10 +84,13 @@ Partial Public Class WinMain
                     cupage.CuBgMode = pagemode
             End Select
 
-            cupage.Number = arList.Item(3)
+            ' A kept picture is followed by the marker "NoBackPicture", which moves the page number
+            ' to item 4.
+            Dim iNum As Integer = If(TypeOf arList.Item(3) Is String, 4, 3)
+            cupage.Number = arList.Item(iNum)
             ' Restore Object 
             Dim i As Integer
-            For i = 4 To arList.Count - 1
+            For i = iNum + 1 To arList.Count - 1
                 PageLoaded = arList.Item(i)
                 ' Each item from index 4 on is matched by the name of its runtime type, so
                 ' renaming a stored class stops it loading. An item of an unlisted type is skipped
@@ -325,9 +329,8 @@ Partial Public Class WinMain
                     Case "SerMp3"
                         Dim serLink1 As SerMp3 = CType(PageLoaded, SerMp3)
                         Dim linkfile As String
-                        ' Every sound is written to "tempmp3" plus its own extension in the
-                        ' program folder. FileMode.Create truncates any file already at that path.
-                        linkfile = My.Application.Info.DirectoryPath & "\tempmp3" & IO.Path.GetExtension(serLink1.LinkFile)
+                        ' Every sound gets a file of its own in the program folder, as videos do.
+                        linkfile = GetVideoName(serLink1.LinkFile)
                         Dim fs As New FileStream(linkfile, FileMode.Create)
                         fs.Write(serLink1.data, 0, serLink1.data.Length)
                         fs.Close()
@@ -340,7 +343,7 @@ Partial Public Class WinMain
                     Case "SerNewMp3"
                         Dim seri1 As SerNewMp3 = CType(PageLoaded, SerNewMp3)
                         Dim linkfile As String
-                        linkfile = My.Application.Info.DirectoryPath & "\tempmp3" & IO.Path.GetExtension(seri1.LinkFile)
+                        linkfile = GetVideoName(seri1.LinkFile)
                         Dim fs As New FileStream(linkfile, FileMode.Create)
                         fs.Write(seri1.data, 0, seri1.data.Length)
                         fs.Close()

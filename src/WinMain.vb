@@ -304,6 +304,11 @@ Partial Public Class WinMain
             For n1 As Integer = iFrom To iTo
                 ShowPage(n1)
                 CPage = CuPage
+                ' A page never shown yet has no layout: it is laid out at screen size first.
+                If CPage.ActualWidth = 0 Then
+                    CPage.Measure(New Size(ScrW, ScrH))
+                    CPage.Arrange(New Rect(New Size(ScrW, ScrH)))
+                End If
 
                 CPage.RenderTransform = TranFrmGrp
 

@@ -83,6 +83,7 @@ Partial Public Class WinOption
         End If
 
         sldOpac1.Value = Val(GetSettingsA("ToolbarOpac1", "0.6"))
+        chkDisPage.IsChecked = bolDispPageNum
     End Sub
 
     Private Sub CheckBox2_Checked(sender As Object, e As System.Windows.RoutedEventArgs) Handles CheckBox1.Checked, CheckBox1.Unchecked, CheckBox2.Checked, CheckBox2.Unchecked, CheckBox3.Checked, CheckBox3.Unchecked, CheckBox4.Checked, CheckBox4.Unchecked, CheckBox5.Checked, CheckBox5.Unchecked
