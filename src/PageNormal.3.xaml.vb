@@ -421,6 +421,7 @@ Partial Public Class PageNormal
         System.Windows.Application.Current.Dispatcher.BeginInvoke(DispatcherPriority.SystemIdle, New System.Windows.Threading.DispatcherOperationCallback(AddressOf mMWin.SwClick), "Arrow")
 
         Me.mPreSelectedImage = mIk.Name
+        If CuMode <> opMode.Arrow Then Me.PrePenMode = CuMode
         Me.CuMode = ModMain.opMode.Arrow
 
         Return mIk

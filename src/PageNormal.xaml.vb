@@ -706,6 +706,11 @@ Partial Public Class PageNormal
     ''' zoom that inkCan_PreviewMouseMove then follows. Object eraser and fill act at once.
     ''' </summary>
     Private Sub inkCan_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+        ' Back on the page's own canvas after placing a picture, the pen used before comes back.
+        If sender Is BackInkCan0 AndAlso CuMode = opMode.Arrow AndAlso mPreSelectedImage <> "" Then
+            mPreSelectedImage = ""
+            Restore2PenMode()
+        End If
         ActInkCan = sender
         Select Case CuMode
             Case opMode.Text
