@@ -13,6 +13,10 @@ Public Class CtrlVideoCap
     Public WinFHost As New System.Windows.Forms.Integration.WindowsFormsHost With {.Margin = New Thickness(1)}
     Public ResizeGrip1 As New Primitives.Thumb With {.Width = 14, .Height = 14, .Cursor = Cursors.SizeNWSE, .HorizontalAlignment = HorizontalAlignment.Right, .VerticalAlignment = VerticalAlignment.Bottom}
     Public UCVC As New VideoCapture.CameraControl
+    ' The board window is layered (AllowsTransparency), where a WinForms child is not drawn, so
+    ' the camera's pictures are shown over it in WPF.
+    Private ImgFrame As New Image With {.Margin = New Thickness(1), .Stretch = Stretch.Fill}
+    Private WithEvents tmFrame As New System.Windows.Threading.DispatcherTimer With {.Interval = TimeSpan.FromMilliseconds(200)}
 
     Public Sub New()
         spTitle.Children.Add(New TextBlock With {.Text = "Camera", .Foreground = Brushes.White, .Margin = New Thickness(6, 3, 6, 3)})
@@ -29,10 +33,12 @@ Public Class CtrlVideoCap
         gd.RowDefinitions.Add(New RowDefinition)
         gd.RowDefinitions.Add(New RowDefinition With {.Height = GridLength.Auto})
         Grid.SetRow(WinFHost, 1)
+        Grid.SetRow(ImgFrame, 1)
         Grid.SetRow(spTool, 2)
         Grid.SetRow(ResizeGrip1, 2)
         gd.Children.Add(spTitle)
         gd.Children.Add(WinFHost)
+        gd.Children.Add(ImgFrame)
         gd.Children.Add(spTool)
         gd.Children.Add(ResizeGrip1)
         Me.Content = gd
@@ -41,7 +47,12 @@ Public Class CtrlVideoCap
     End Sub
 
     Private Sub CtrlVideoCap_IsVisibleChanged(ByVal sender As Object, ByVal e As DependencyPropertyChangedEventArgs) Handles Me.IsVisibleChanged
-        If IsVisible Then UCVC.OpenInterfaces()
+        If IsVisible Then UCVC.OpenInterfaces() : tmFrame.Start()
+    End Sub
+
+    Private Sub tmFrame_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles tmFrame.Tick
+        If Not IsVisible Then tmFrame.Stop() : Exit Sub
+        ImgFrame.Source = Bitmap2BitmapImage(UCVC.GetFrame(), "png")
     End Sub
 
     Private Sub ResizeGrip1_DragDelta(ByVal sender As Object, ByVal e As Primitives.DragDeltaEventArgs)

@@ -177,6 +177,7 @@ Partial Public Class WinMain
                         Next i
 
                         oExcel.Quit()
+                        If ArrPages.Count = 0 Then KeepPages(oldPages) : Exit Sub
 
                         ShowFirstPage()
 
@@ -300,6 +301,7 @@ Partial Public Class WinMain
                         ClearLBPageShot()
 
                         Dim imgs() As System.Drawing.Bitmap = convertPPTToImage(tFileName)
+                        If imgs.Length = 0 Then KeepPages(oldPages) : Exit Sub
 
                         For i As Integer = 0 To imgs.Length - 1
                             Dim newPg As New PageNormal

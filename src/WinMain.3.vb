@@ -158,7 +158,7 @@ Partial Public Class WinMain
                         aDoc.SaveAs(fn, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj, nullobj)
 
                         wordApp.Quit()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(wordApp)
+                        If System.Runtime.InteropServices.Marshal.IsComObject(wordApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(wordApp)
                         wordApp = Nothing
 
                         Msg.Close()

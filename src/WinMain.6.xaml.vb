@@ -273,7 +273,7 @@ Partial Public Class WinMain
         ' sliding does not move the toolbar.
         Pscs.DragCanvas.SetCanBeDragged(CanPlaybackToolbar, False)
     End Sub
-    Private Sub butPlayClose_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles butPlayClose.MouseLeave, butGofirst.MouseLeave, SldPlaySpeed.MouseLeave
+    Private Sub butPlayClose_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles butPlayClose.MouseLeave, butGofirst.MouseLeave, SldPlaySpeed.MouseLeave, butPlayPause.MouseLeave
         Pscs.DragCanvas.SetCanBeDragged(CanPlaybackToolbar, True)
     End Sub
 

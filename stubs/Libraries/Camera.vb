@@ -28,7 +28,7 @@ Namespace VideoCapture
 
         ' The current picture, the size of the control.
         Public Function GetFrame() As Bitmap
-            Dim bmp As New Bitmap(Math.Max(Width, 1), Math.Max(Height, 1))
+            Dim bmp As New Bitmap(If(Width > 1, Width, 320), If(Height > 1, Height, 240))
             Dim t As DateTime = DateTime.Now
             Using g As Graphics = Graphics.FromImage(bmp)
                 g.Clear(Color.DimGray)

@@ -30,8 +30,8 @@ Namespace Pscs
 
         Private mChild As UIElement      ' child under the press, Nothing when no drag can start
         Private mStart As Point          ' press position in canvas coordinates
-        Private mX, mY As Double         ' child's Left (or Right) and Top (or Bottom) at the press
-        Private mByRight, mByBottom As Boolean
+        Private mX, mY As Double         ' child's Left and Top (or Bottom) at the press
+        Private mByBottom As Boolean
         Private mMoving As Boolean
 
         Protected Overrides Sub OnPreviewMouseLeftButtonDown(ByVal e As MouseButtonEventArgs)
@@ -43,17 +43,9 @@ Namespace Pscs
             If el Is Nothing OrElse Not GetCanBeDragged(el) Then Exit Sub
             mChild = el
             mStart = e.GetPosition(Me)
-            If IsInkPlaced(el) Then
-                mByRight = False
-                mByBottom = False
-                mX = Num(InkCanvas.GetLeft(el))
-                mY = Num(InkCanvas.GetTop(el))
-            Else
-                mByRight = Double.IsNaN(GetLeft(el)) AndAlso Not Double.IsNaN(GetRight(el))
-                mByBottom = Double.IsNaN(GetTop(el)) AndAlso Not Double.IsNaN(GetBottom(el))
-                mX = Num(If(mByRight, GetRight(el), GetLeft(el)))
-                mY = Num(If(mByBottom, GetBottom(el), GetTop(el)))
-            End If
+            mByBottom = Double.IsNaN(GetTop(el)) AndAlso Not Double.IsNaN(GetBottom(el))
+            mX = Num(GetLeft(el))
+            mY = Num(If(mByBottom, GetBottom(el), GetTop(el)))
         End Sub
 
         ' The press itself is left to the child (clicks still work); the drag starts once the
@@ -74,13 +66,13 @@ Namespace Pscs
                 mMoving = True
                 CaptureMouse()
             End If
-            Dim x As Double = If(mByRight, mX - dx, mX + dx)
+            Dim x As Double = mX + dx
             Dim y As Double = If(mByBottom, mY - dy, mY + dy)
             If Not AllowDragOutOfView Then
                 x = Math.Max(0, Math.Min(x, ActualWidth - mChild.RenderSize.Width))
                 y = Math.Max(0, Math.Min(y, ActualHeight - mChild.RenderSize.Height))
             End If
-            If mByRight Then SetRight(mChild, x) Else SetLeft(mChild, x)
+            SetLeft(mChild, x)
             If mByBottom Then SetBottom(mChild, y) Else SetTop(mChild, y)
             e.Handled = True
         End Sub
@@ -106,23 +98,6 @@ Namespace Pscs
             mMoving = False
             If wasMoving Then ReleaseMouseCapture()
         End Sub
-
-        ' The page places its ink layers with InkCanvas.Left/Top (PageNormal.3 AddInkImage ...), which
-        ' a Canvas ignores; such a child is arranged there as long as it has no Canvas position.
-        Protected Overrides Function ArrangeOverride(ByVal arrangeSize As Size) As Size
-            MyBase.ArrangeOverride(arrangeSize)
-            For Each c As UIElement In InternalChildren
-                If c IsNot Nothing AndAlso IsInkPlaced(c) Then
-                    c.Arrange(New Rect(New Point(Num(InkCanvas.GetLeft(c)), Num(InkCanvas.GetTop(c))), c.DesiredSize))
-                End If
-            Next
-            Return arrangeSize
-        End Function
-
-        Private Shared Function IsInkPlaced(ByVal c As UIElement) As Boolean
-            Return Double.IsNaN(GetLeft(c)) AndAlso Double.IsNaN(GetRight(c)) AndAlso Double.IsNaN(GetTop(c)) AndAlso Double.IsNaN(GetBottom(c)) AndAlso
-                   Not (Double.IsNaN(InkCanvas.GetLeft(c)) AndAlso Double.IsNaN(InkCanvas.GetTop(c)))
-        End Function
 
         ' The direct child of this canvas that holds the element under the mouse.
         Private Function ChildUnder(ByVal d As DependencyObject) As UIElement

@@ -134,8 +134,10 @@ Public Class SearchServer
                </entry>
     End Function
 
+    ' The client sends the keywords as UTF-8 (on Windows, QueryString would decode them with the
+    ' system code page).
     Private Shared Function Arg(ByVal req As HttpListenerRequest, ByVal name As String) As String
-        Return If(req.QueryString(name), "").Trim("'"c)
+        Return If(System.Web.HttpUtility.ParseQueryString(req.Url.Query, System.Text.Encoding.UTF8)(name), "").Trim("'"c)
     End Function
 
     ' Small below 200 pixels on the longer side, Medium up to 500, Large above; Nothing if not an image.
