@@ -73,10 +73,7 @@ Namespace Microsoft.Office.Interop.Excel
     End Class
 
     Public Class FreeformBuilder
-        Private mNodes As New List(Of Single())
-
         Public Sub AddNodes(ByVal SegmentType As MsoSegmentType, ByVal EditingType As MsoEditingType, ByVal X1 As Single, ByVal Y1 As Single)
-            mNodes.Add({X1, Y1})
         End Sub
 
         Public Function ConvertToShape() As Shape
