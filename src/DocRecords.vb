@@ -4,94 +4,86 @@
 ' no fill; dashArray is the DoubleCollection text; strokes are the StrokeCollectionConverter text
 ' or "NoStrokes"; data is the whole media file.
 
-<Serializable> Public Class SeLine
-    Public p1, p2 As Point
+' The stroke, dash, fill and thickness every shape keeps.
+<Serializable> Public MustInherit Class SeShape
     Public stk, dashArray, fil As String
     Public thick As Double
+End Class
+
+<Serializable> Public Class SeLine
+    Inherits SeShape
+    Public p1, p2 As Point
 End Class
 
 <Serializable> Public Class SeRectangle
+    Inherits SeShape
     Public p1, p2, p3, p4 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeEllipse
+    Inherits SeShape
     Public p1, p2, p3, p4 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeSquare
+    Inherits SeShape
     Public p1, p2, p3, p4 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeCircle
+    Inherits SeShape
     Public p1, p2 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeCircle2
+    Inherits SeShape
     Public p1, p2 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeCircle3
+    Inherits SeShape
     Public p1, p2, p3 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeTriangle
+    Inherits SeShape
     Public p1, p2, p3 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeParallelogram
+    Inherits SeShape
     Public p1, p2, p3 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 ''' <summary>
 ''' P5 stays (0,0) for a four-corner polygon.
 ''' </summary>
 <Serializable> Public Class SePolyon
+    Inherits SeShape
     Public p1, p2, P3, P4, P5 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeRegPolygon
+    Inherits SeShape
     Public p1, p2 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SeCooidinate
+    Inherits SeShape
     Public p1, p2 As Point
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 ''' <summary>
 ''' A plain WPF Rectangle placed by InkCanvas Left/Top.
 ''' </summary>
 <Serializable> Public Class SerRectange
+    Inherits SeShape
     Public w, h, Lft, top, radx, rady As Double
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 <Serializable> Public Class SerEllipse
+    Inherits SeShape
     Public w, h, Lft, top As Double
-    Public stk, dashArray, fil As String
-    Public thick As Double
 End Class
 
 ''' <summary>
