@@ -35,7 +35,8 @@ Public Class MixToorbar
         WinTitle.Text = "GLBoard"
         ' Starts near the right edge. On a 1920x1080 primary screen, Left is 1830 and Top is 420.
         Me.Left = System.Windows.SystemParameters.PrimaryScreenWidth - 90
-        Me.Top = System.Windows.SystemParameters.PrimaryScreenHeight / 2 - 120
+        ' On a smaller screen it is raised so that its lowest buttons stay on screen.
+        Me.Top = Math.Min(System.Windows.SystemParameters.PrimaryScreenHeight / 2 - 120, System.Windows.SystemParameters.PrimaryScreenHeight - Me.Height)
 
         labColor.ContextMenu = getColorDropMenu(0)
     End Sub
@@ -264,7 +265,7 @@ Public Class MixToorbar
 
     ''' <summary>
     ''' Docks the bar at the top edge when it is left at or above the top, or within 60 px of the
-    ''' bottom. Only 5 px stay visible: with Height 306, Top becomes -301. Left is clamped so the
+    ''' bottom. Only 5 px stay visible: with Height 545, Top becomes -540. Left is clamped so the
     ''' bar stays on screen.
     ''' </summary>
     Private Sub MixToorbar_MouseLeave(sender As Object, e As System.Windows.Input.MouseEventArgs) Handles Me.MouseLeave

@@ -718,6 +718,7 @@ Partial Public Class PageNormal
                 CuTextBox = NewCtrlTextBox()
                 CuTextBox.inkColor = mInkColor
                 CuTextBox.inkW = mInkW
+                CuTextBox.TB1.Foreground = New SolidColorBrush(mInkColor)
                 myDrapCan0.Children.Add(CuTextBox)
                 Canvas.SetLeft(CuTextBox, op.X)
                 Canvas.SetTop(CuTextBox, op.Y)

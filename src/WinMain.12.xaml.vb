@@ -36,6 +36,7 @@ Partial Public Class WinMain
         mMism = New CMouseDrivedStateMachine
         mOfficeAnnote = New COfficeFileAnnote
         m_analyzer = New InkAnalyzer '智能笔; EndMe disposes it
+        AddHandler m_analyzer.ResultsUpdated, Sub(s, r) m_analyzer_ResultsUpated_sync(m_analyzer, r.Status)
         MixTB = New MixToorbar
         MixTB.MainWin = Me
         MiniBar = New WinToolbar3 With {.CmdWin = Me}
@@ -128,6 +129,10 @@ Partial Public Class WinMain
                     iPageNumber += 1
                 Next
                 ShowFirstPage()
+                ' The rebuilt pages take the current pen, as after Open.
+                inkColor = inkColor
+                inkColorF = inkColorF
+                InkW = InkW
             End If
         Catch ex As Exception
         End Try

@@ -131,6 +131,7 @@ Partial Public Class WinMain
         Select Case sCmd
             Case "cut", "copy"
                 If bolSelected Then
+                    CopyInkPt = ink.GetSelectionBounds.TopLeft
                     If sCmd = "cut" Then ink.CutSelection() Else ink.CopySelection()
                     CopyCutShp = Nothing
                 ElseIf CuSp IsNot Nothing Then
@@ -141,10 +142,11 @@ Partial Public Class WinMain
                     End If
                 End If
             Case "paste"
+                ' The copy lands a little beside the original.
                 If CopyCutShp Is Nothing Then
-                    If ink.CanPaste Then ink.Paste()
+                    CopyInkPt += New Vector(20, 20)
+                    If ink.CanPaste Then ink.Paste(CopyInkPt)
                 Else
-                    ' The copy lands a little beside the original.
                     Dim shp As BaseSp = Activator.CreateInstance(CopyCutShp.GetType, CuPage.BackInkCan0)
                     For i As Integer = 0 To CopyCutShp.PtCount - 1
                         shp.AddPoint(CopyCutShp.Pt(i) + New Vector(20, 20))
@@ -171,7 +173,8 @@ Partial Public Class WinMain
     End Sub
 
     ''' <summary>
-    ''' Puts pictures, videos, Flash and sound files on the current page.
+    ''' Puts pictures, videos, Flash and sound files on the visible part of the current page;
+    ''' Undo takes a picture, video or Flash panel back.
     ''' </summary>
     Private Sub ImportFiles()
         Dim odlg As New Forms.OpenFileDialog
@@ -179,12 +182,20 @@ Partial Public Class WinMain
         odlg.Multiselect = True
         If odlg.ShowDialog <> Forms.DialogResult.OK Then Exit Sub
         For Each fn As String In odlg.FileNames
+            Dim el As UIElement = Nothing
             Select Case IO.Path.GetExtension(fn).ToLower
-                Case ".jpg", ".jpeg", ".gif", ".png", ".bmp" : AddInkImage(fn)
-                Case ".wmv", ".avi", ".asf", ".mpg" : AddInkVideoPlayer(fn)
-                Case ".swf" : AddInkFlash(fn)
-                Case ".mp3", ".wma", ".wav", ".mid" : AddSound(fn)
+                Case ".jpg", ".jpeg", ".gif", ".png", ".bmp" : el = AddInkImage(fn)
+                Case ".wmv", ".avi", ".asf", ".mpg" : el = AddInkVideoPlayer(fn)
+                Case ".swf" : el = AddInkFlash(fn)
+                Case ".mp3", ".wma", ".wav", ".mid" : AddSound(fn, CuPage.BeginOP.X + 200, CuPage.BeginOP.Y + 200)
             End Select
+            If el IsNot Nothing Then
+                Dim x As Double = CuPage.BeginOP.X + Canvas.GetLeft(el)
+                Dim y As Double = CuPage.BeginOP.Y + Canvas.GetTop(el)
+                Canvas.SetLeft(el, x)
+                Canvas.SetTop(el, y)
+                CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, el, x, y)
+            End If
         Next
     End Sub
 

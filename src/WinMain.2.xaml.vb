@@ -341,6 +341,8 @@ Partial Public Class WinMain
                     MyFrame3.Content = oScrCut
                     MyFrame3.Visibility = Windows.Visibility.Visible
                     Me.Visibility = Windows.Visibility.Visible
+                    ' Esc reaches the page only once it is shown in the frame.
+                    Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.ContextIdle, New Action(Sub() oScrCut.Focus()))
                 Case "video"
                     ShowVideo()
                 Case "videocap"

@@ -388,8 +388,7 @@ Partial Public Class WinMain
     End Sub
     Public Function Switch2OpMode(ByVal mode As String) As Boolean
         Try
-            ' Pencil, multi-pen and zineng all pass "pen" and differ only in the button given.
-            ' Unknown modes do nothing.
+            ' Each pen mode passes its own button's tag. Unknown modes do nothing.
             Select Case mode.ToLower
                 Case "arrow"
                     ' Unlike the pen modes, this branch does not activate the window.
@@ -400,17 +399,17 @@ Partial Public Class WinMain
                     If Me.WindowState = Windows.WindowState.Minimized Then Me.WindowState = Windows.WindowState.Normal
                     Me.Activate()
                 Case "pencil"
-                    cbMouseLeftButtonUpTB("pen", cbPencil)
+                    cbMouseLeftButtonUpTB("pencil", cbPencil)
 
                     If Me.WindowState = Windows.WindowState.Minimized Then Me.WindowState = Windows.WindowState.Normal
                     Me.Activate()
                 Case "multipen"
-                    cbMouseLeftButtonUpTB("pen", cbMultiPen)
+                    cbMouseLeftButtonUpTB("multipen", cbMultiPen)
 
                     If Me.WindowState = Windows.WindowState.Minimized Then Me.WindowState = Windows.WindowState.Normal
                     Me.Activate()
                 Case "zineng"
-                    cbMouseLeftButtonUpTB("pen", cbzineng)
+                    cbMouseLeftButtonUpTB("zineng", cbzineng)
 
                     If Me.WindowState = Windows.WindowState.Minimized Then Me.WindowState = Windows.WindowState.Normal
                     Me.Activate()

@@ -71,6 +71,7 @@ Partial Public Class WinMain
     Dim CP As Point ' cuttent point
 
     Dim CopyCutShp As BaseSp 'the object, having been copied
+    Dim CopyInkPt As Point 'top-left corner of the ink last copied or pasted
     Friend IsHighlighter As Boolean 'whether be highlighter 
 
 #End Region

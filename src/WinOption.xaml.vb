@@ -35,6 +35,7 @@ Partial Public Class WinOption
         TreeView1.Items.Add(ti)
 
         Me.Background = Application.Current.Resources("LineGBG")
+        SetWinLang(Me)
 
         LoadOption()
         bolLoaded = True

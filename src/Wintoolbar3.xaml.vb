@@ -84,6 +84,8 @@ Partial Public Class WinToolbar3
 
     Private Sub cb_MouseLeftButtonUp(sender As Object, e As System.Windows.Input.MouseButtonEventArgs)
         Dim cb As CtrlButton = CType(sender, CtrlButton)
+        ' Every button but Windows acts on the board, so the board is shown under the bar.
+        If CStr(cb.Tag) <> "windows" Then mCmdWin.Show() : Topmost = False : Topmost = True
         cbMouseLeftButtonUp(CStr(cb.Tag), cb)
     End Sub
     Private Sub cbMouseLeftButtonUp(ByVal cbTag As String, Optional ByVal cb As CtrlButton = Nothing)

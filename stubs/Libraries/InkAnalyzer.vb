@@ -1,7 +1,8 @@
-' Stands in for InkAnalyzer and AnalysisStatus of the Tablet PC ink analysis library (IAWinFX,
-' namespace System.Windows.Ink): the project's own plain stand-in, written from the program's
-' callers. Handwriting recognition is not rebuilt: the analyzer keeps the strokes it is given and
-' reports a finished analysis with no recognised results. It holds no WPF-typed field.
+' Stands in for InkAnalyzer, AnalysisStatus and ResultsUpdatedEventArgs of the Tablet PC ink
+' analysis library (IAWinFX, namespace System.Windows.Ink): the project's own plain stand-in,
+' written from the program's callers. Handwriting recognition is not rebuilt: the analyzer keeps
+' the strokes it is given and reports a finished analysis with no recognised results. It holds no
+' WPF-typed field.
 Imports System.Collections
 
 Namespace System.Windows.Ink
@@ -10,12 +11,16 @@ Namespace System.Windows.Ink
 
         Private mStrokes As New ArrayList
 
+        ' Raised when a background analysis ends, with its status.
+        Public Event ResultsUpdated As ResultsUpdatedEventHandler
+
         Public Sub AddStroke(ByVal s As Stroke)
             mStrokes.Add(s)
         End Sub
 
-        ' Analysis "runs" at once; there are no results to wait for.
+        ' Analysis "runs" at once, so its end is reported before this returns.
         Public Function BackgroundAnalyze() As Boolean
+            RaiseEvent ResultsUpdated(Me, New ResultsUpdatedEventArgs(Analyze()))
             Return True
         End Function
 
@@ -55,6 +60,19 @@ Namespace System.Windows.Ink
             For Each s As Stroke In strokeList
                 Strokes.Add(s)
             Next
+        End Sub
+
+    End Class
+
+    Public Delegate Sub ResultsUpdatedEventHandler(ByVal sender As Object, ByVal e As ResultsUpdatedEventArgs)
+
+    Public Class ResultsUpdatedEventArgs
+        Inherits EventArgs
+
+        Public ReadOnly Status As AnalysisStatus
+
+        Public Sub New(ByVal status As AnalysisStatus)
+            Me.Status = status
         End Sub
 
     End Class
