@@ -19,6 +19,8 @@ Class CompPic
             ' units.
             Me.Height = p.Height
             Me.Width = p.Width
+            ' The PNG copy in ms is all that is needed now: the bitmap lets go of the file.
+            p.Dispose()
 
 
             imageCtrl.Source = bi.ConvertFrom(ms)

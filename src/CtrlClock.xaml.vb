@@ -6,8 +6,18 @@ Imports Pscs
 
 Public Class CtrlClock
 
+    ' The running clock's timer; Nothing while the clock is stopped.
+    Private timer As System.Timers.Timer
+
     Private Sub ButBegin_Click(sender As Object, e As RoutedEventArgs) Handles ButBegin.Click
-        Dim timer As System.Timers.Timer = New System.Timers.Timer
+        ' A click while the clock runs (the button reads Stop) stops it.
+        If timer IsNot Nothing Then
+            timer.Dispose()
+            timer = Nothing
+            ButBegin.Content = "Start"
+            Exit Sub
+        End If
+        timer = New System.Timers.Timer
         timer.Interval = 1000
         AddHandler timer.Elapsed, AddressOf Me.tm_SetClock
         timer.Start()

@@ -169,7 +169,9 @@ Public Class KeywordsCookies
             End If
             doc.Save(mCookiesFullPath)
         Catch ex As Exception
+            ' The keyword could not be stored: it is refused as an empty one is.
             MessageBox.Show(ex.Message)
+            Return -1
         End Try
         Return 0
     End Function

@@ -321,7 +321,7 @@ Partial Public Class WinMain
                     ' the saved page does not depend on the file later. The file must still exist
                     ' at Fname, or the save stops with an exception.
                     Dim fs As FileStream = New FileStream(WangCan.Fname, FileMode.Open, FileAccess.Read)
-                    Dim b(fs.Length) As Byte
+                    Dim b(fs.Length - 1) As Byte
                     fs.Read(b, 0, b.Length)
                     fs.Close()
                     sp.data = b
@@ -337,7 +337,7 @@ Partial Public Class WinMain
                     Dim sp As SerVideo = New SerVideo
                     sp.LinkFile = WangCan.Fname
                     Dim fs As FileStream = New FileStream(WangCan.Fname, FileMode.Open, FileAccess.Read)
-                    Dim b(fs.Length) As Byte
+                    Dim b(fs.Length - 1) As Byte
                     fs.Read(b, 0, b.Length)
                     fs.Close()
                     sp.data = b
@@ -352,7 +352,7 @@ Partial Public Class WinMain
                     Dim sp As SerFlash = New SerFlash
                     sp.LinkFile = WangCan.Fname
                     Dim fs As FileStream = New FileStream(WangCan.Fname, FileMode.Open, FileAccess.Read)
-                    Dim b(fs.Length) As Byte
+                    Dim b(fs.Length - 1) As Byte
                     fs.Read(b, 0, b.Length)
                     fs.Close()
                     sp.data = b
@@ -400,7 +400,7 @@ Partial Public Class WinMain
                     Dim sp As SerMp3 = New SerMp3
                     sp.LinkFile = WangCan.Fname
                     Dim fls As FileStream = New FileStream(WangCan.Fname, FileMode.Open, FileAccess.Read)
-                    Dim bt(fls.Length) As Byte
+                    Dim bt(fls.Length - 1) As Byte
                     fls.Read(bt, 0, bt.Length)
                     fls.Close()
                     sp.data = bt
@@ -413,7 +413,7 @@ Partial Public Class WinMain
                     Dim sp As SerNewMp3 = New SerNewMp3
                     sp.LinkFile = WangCan.Fname
                     Dim fls As FileStream = New FileStream(WangCan.Fname, FileMode.Open, FileAccess.Read)
-                    Dim bt(fls.Length) As Byte
+                    Dim bt(fls.Length - 1) As Byte
                     fls.Read(bt, 0, bt.Length)
                     fls.Close()
                     sp.data = bt
@@ -520,7 +520,7 @@ Partial Public Class WinMain
         If res = System.Windows.Forms.DialogResult.Cancel Then
             Exit Sub
         End If
-        Dim Path As String = fc.FileName.ToLower
+        Dim Path As String = fc.FileName
         If Path = "" Then Exit Sub
         Dim ext = Path.Substring(Path.LastIndexOf(".") + 1).ToLower
         Select Case ext

@@ -11,6 +11,10 @@ Public Class NorvavanBSearchImage
     ''' Shared by all instances, so every worker waits on, and is woken by, the same handle.
     ''' </summary>
     Private Shared mESearchmore As System.Threading.EventWaitHandle
+    ''' <summary>
+    ''' One generator for every key pick, so tries made close together draw different keys.
+    ''' </summary>
+    Private Shared mRandom As New System.Random()
 
     Private mDownloadSavePath As String         'NorvavanBSearchImage输出图片存储路径
     Private mQueryKeywords As String            '查询关键字
@@ -250,9 +254,11 @@ Public Class NorvavanBSearchImage
             Dim container As BingSearchContainer = New BingSearchContainer(New Uri(gBSearchConfig.Get_rootUrl()))
             While (keySelectFailureThreshold < keySelectFailureMaxCount)
                 keySelectFailureThreshold += 1
-                ' An empty key still uses one of the ten attempts.
+                ' An empty key still uses one of the ten attempts; the last one ends the session as a
+                ' failed request does.
                 accountKey = GetAccountKeyByRandom()
                 If accountKey = "" Then
+                    If keySelectFailureThreshold = keySelectFailureMaxCount Then RaiseEvent mELoadFailureTips()
                     Continue While
                 End If
 
@@ -313,6 +319,7 @@ Public Class NorvavanBSearchImage
                         ' against the ten attempts.
                         If innerMessage.StartsWith(INSUFFICIENT_FAILTIPS2) Then
                             gBSearchConfig.Set_accountKey(mCurSelectedAccountKey, True)
+                            If keySelectFailureThreshold = keySelectFailureMaxCount Then RaiseEvent mELoadFailureTips()
                             Continue While
                         End If
                     End If
@@ -369,10 +376,9 @@ Public Class NorvavanBSearchImage
         keySelectFailureMaxCount = CByte(Math.Min(keyCount, 10))
         While (keySelectFailureThreshold < keySelectFailureMaxCount)
             keySelectFailureThreshold += 1
-            Dim random As System.Random = New System.Random()
             ' The chosen index is kept in mCurSelectedAccountKey, which MakeRequest uses to flag
             ' the key on a balance failure.
-            mCurSelectedAccountKey = CShort(random.Next(keyCount))
+            mCurSelectedAccountKey = CShort(mRandom.Next(keyCount))
             Dim errorTemp As String = ""
             ' Get_accountKey returning False means the key was read and can be used; True leaves
             ' the result empty.
@@ -553,15 +559,21 @@ Public Class NorvavanImageSearchUlity
         If isPageShotsCompleted = False Then
         End If
 
-        ' True while total downloads are below the configured maximum. An exhausted list then asks
-        ' for another batch instead of disabling the next button.
-        isDownloadCompleted = (mTotalDownloads < NorvavanBSearchImage.gBSearchConfig.Get_maxDownloads())
+        ' True while a search runs and total downloads are below the configured maximum. An
+        ' exhausted list then asks for another batch instead of disabling the next button; a
+        ' keyword shown from its folder alone has no search to ask.
+        isDownloadCompleted = mNorvavanBSearchImage IsNot Nothing AndAlso (mTotalDownloads < NorvavanBSearchImage.gBSearchConfig.Get_maxDownloads())
         If mCurPageIndex = 2 Then
             EnablePrePageButton(True)
         End If
 
         If restimages <= 0 Then
             If isDownloadCompleted Then
+                ' A full page gives way to the next one, which the new batch fills as it arrives.
+                If isPageShotsCompleted Then
+                    mPhotos.Clear()
+                    mCurPageShows = 0
+                End If
                 SearchMore()
             Else
                 EnableNextPageButton(False)
@@ -610,6 +622,7 @@ Public Class NorvavanImageSearchUlity
             For i As Integer = preindexB To indexB
                 mPhotos.Add(New ImageItemInfo(mValidImageNameList.Item(i)))
             Next
+            mCurPageShows = imagesPerPage
 
             EnableNextPageButton(True)
         End If
@@ -646,6 +659,8 @@ Public Class NorvavanImageSearchUlity
                     For Each Str As String In imageList
                         mValidImageNameList.Add(Str)
                     Next
+                    ' No search runs for these pictures, so paging past them asks for no more.
+                    mNorvavanBSearchImage = Nothing
                     ShowNextPage()
                     Return True
                 End If
@@ -661,8 +676,9 @@ Public Class NorvavanImageSearchUlity
             ' its parameter.
             mSearchThread = New Threading.Thread(AddressOf StartNewSearchThread)
             mSearchThread.Start(Me)
+            Return True
         Catch ex As Exception
-
+            System.Windows.MessageBox.Show(ex.Message, OemInfo.AppTitle)
         End Try
     End Function
 

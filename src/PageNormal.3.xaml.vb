@@ -40,12 +40,14 @@ Partial Public Class PageNormal
             End If
             Return CType(8, HitTestResultBehavior)
         ElseIf visual.GetType.IsAssignableFrom(GetType(Line)) Then
-            ' A Line is removed in every mode, Fill included. The spLine branch below behaves the
-            ' same way.
-            ActInkCan.Children.Remove(CType(visual, UIElement))
+            ' A Line is removed only by the eraser; a line has nothing to fill. The spLine branch
+            ' below behaves the same way.
+            If CuMode = opMode.EraseStroke Then ActInkCan.Children.Remove(CType(visual, UIElement))
         ElseIf visual.GetType.IsAssignableFrom(GetType(spLine)) Then
-            CType(visual, spLine).RemoveCtrlPoint()
-            ActInkCan.Children.Remove(CType(visual, UIElement))
+            If CuMode = opMode.EraseStroke Then
+                CType(visual, spLine).RemoveCtrlPoint()
+                ActInkCan.Children.Remove(CType(visual, UIElement))
+            End If
         ElseIf visual.GetType.IsAssignableFrom(GetType(spEllipse)) Then
             If CuMode = opMode.EraseStroke Then
                 CType(visual, spEllipse).RemoveCtrlPoint()
@@ -166,7 +168,10 @@ Partial Public Class PageNormal
         Dim b2 As System.Drawing.Bitmap = New System.Drawing.Bitmap(s)
         g.DrawImage(b2, 0, 0)
         g.Dispose()
+        b2.Dispose()
+        System.IO.File.Delete(s)
         CanScreenShot.Background = New ImageBrush(PublicCls.Bitmap2BitmapImage(bmp, "jpg"))
+        bmp.Dispose()
 
         CanScreenShot.Visibility = Visibility.Visible
 
@@ -458,7 +463,7 @@ Partial Public Class PageNormal
         savefile.Filter = "*.png|*.png|*.jpg|*.jpg|*.bmp|*.bmp|*.isf|*.isf"
         savefile.ShowDialog()
         ' A cancelled dialog leaves FileName empty, so nothing is saved.
-        Dim tmpPhoto As String = savefile.FileName.ToLower
+        Dim tmpPhoto As String = savefile.FileName
 
 
         If tmpPhoto <> "" Then
@@ -490,7 +495,6 @@ Partial Public Class PageNormal
 
     Private Sub ExportImage(ByVal Can As InkCanvas, ByVal fn As String, ByVal imgtye As String, ByVal x As Short, ByVal y As Short)
 
-        Dim fs = New FileStream(fn, FileMode.Create)
         Dim w As Short = CShort(Can.ActualWidth)
         Dim h As Short = CShort(Can.ActualHeight)
         Dim sz As New Windows.Size(Can.ActualWidth, Can.ActualHeight)
@@ -522,9 +526,10 @@ Partial Public Class PageNormal
         '创建一帧
         encoder.Frames.Add(BitmapFrame.Create(bmpImg))
         '保存
-
-        encoder.Save(fs)
-        fs.Close()
+        ' The file is made only once the picture is ready, and closed whatever the encoder does.
+        Using fs As New FileStream(fn, FileMode.Create)
+            encoder.Save(fs)
+        End Using
 
     End Sub
     '添加新视频
@@ -545,7 +550,7 @@ Partial Public Class PageNormal
         MyInkCan.DefaultDrawingAttributes.Color = mInkColor
         MyInkCan.DefaultDrawingAttributes.IsHighlighter = MWin.IsHighlighter
         MyInkCan.DefaultDrawingAttributes.Width = mInkW
-        MyInkCan.DefaultDrawingAttributes.Height = mInkW
+        MyInkCan.DefaultDrawingAttributes.Height = mInkH
         AddHandler MyInkCan.PreviewMouseLeftButtonDown, AddressOf inkCan_PreviewMouseLeftButtonDown
         AddHandler MyInkCan.PreviewMouseMove, AddressOf inkCan_PreviewMouseMove
         AddHandler MyInkCan.PreviewMouseLeftButtonUp, AddressOf inkCan_PreviewMouseLeftButtonUp

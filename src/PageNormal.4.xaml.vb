@@ -174,7 +174,7 @@ Partial Public Class PageNormal
             NewIV.DefaultDrawingAttributes.Color = mInkColor
             NewIV.DefaultDrawingAttributes.IsHighlighter = MWin.IsHighlighter
             NewIV.DefaultDrawingAttributes.Width = mInkW
-            NewIV.DefaultDrawingAttributes.Height = mInkW
+            NewIV.DefaultDrawingAttributes.Height = mInkH
             AddHandler NewIV.PreviewMouseLeftButtonDown, AddressOf inkCan_PreviewMouseLeftButtonDown
             AddHandler NewIV.PreviewMouseMove, AddressOf inkCan_PreviewMouseMove
             AddHandler NewIV.PreviewMouseLeftButtonUp, AddressOf inkCan_PreviewMouseLeftButtonUp

@@ -40,6 +40,9 @@ Partial Public Class PageNormal
                 CaptureScreen()
                 myPrintDoc.Print()
             End If
+            PPDlg.Dispose()
+            pd.Dispose()
+            myPrintDoc.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -59,6 +62,8 @@ Partial Public Class PageNormal
             objPrintPreview.PrintPreviewControl.Zoom = 1
             objPrintPreview.WindowState = System.Windows.Forms.FormWindowState.Maximized
             objPrintPreview.ShowDialog()
+            objPrintPreview.Dispose()
+            myPrintDoc.Dispose()
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -505,7 +510,9 @@ Partial Public Class PageNormal
         myBitmapEncoder.Save(ms) '保存
         ms.Close()
 
-        ' A Bitmap loaded from a file keeps that file open for as long as the Bitmap lives.
+        ' A Bitmap loaded from a file keeps that file open for as long as the Bitmap lives, so the
+        ' one of the last capture is let go first.
+        If img IsNot Nothing Then img.Dispose()
         img = New System.Drawing.Bitmap(filepath)
 
 

@@ -35,6 +35,11 @@ Partial Public Class WinMain
             DragCanvas.SetCanBeDragged(oCtrlCanVideo, True)
 
             AddHandler oCtrlCanVideo.ScrShot, AddressOf AddVideoScr
+            ' The pen handlers are joined once, with the player.
+            AddHandler oCtrlCanVideo.InkCanvas1.MouseEnter, AddressOf inkCanVideo_MouseEnter
+            AddHandler oCtrlCanVideo.InkCanvas1.PreviewMouseLeftButtonDown, AddressOf inkCanVideo_PreviewMouseLeftButtonDown
+            AddHandler oCtrlCanVideo.InkCanvas1.PreviewMouseMove, AddressOf inkCanVideo_PreviewMouseMove
+            AddHandler oCtrlCanVideo.InkCanvas1.PreviewMouseLeftButtonUp, AddressOf inkCanVideo_PreviewMouseLeftButtonUp
         End If
         oCtrlCanVideo.Visibility = Visibility.Visible
         oCtrlCanVideo.InkCanvas1.DefaultDrawingAttributes.Color = mInkColor
@@ -45,12 +50,6 @@ Partial Public Class WinMain
         ' Smoothing and pressure follow the current page, so CuPage must be set before this runs.
         oCtrlCanVideo.InkCanvas1.DefaultDrawingAttributes.FitToCurve = CuPage.BackInkCan0.DefaultDrawingAttributes.FitToCurve
         oCtrlCanVideo.InkCanvas1.DefaultDrawingAttributes.IgnorePressure = CuPage.BackInkCan0.DefaultDrawingAttributes.IgnorePressure
-
-        ' These handlers are added on every call, including when the player already exists.
-        AddHandler oCtrlCanVideo.InkCanvas1.MouseEnter, AddressOf inkCanVideo_MouseEnter
-        AddHandler oCtrlCanVideo.InkCanvas1.PreviewMouseLeftButtonDown, AddressOf inkCanVideo_PreviewMouseLeftButtonDown
-        AddHandler oCtrlCanVideo.InkCanvas1.PreviewMouseMove, AddressOf inkCanVideo_PreviewMouseMove
-        AddHandler oCtrlCanVideo.InkCanvas1.PreviewMouseLeftButtonUp, AddressOf inkCanVideo_PreviewMouseLeftButtonUp
 
         oCtrlCanVideo.Tag = 1
     End Sub
@@ -153,9 +152,9 @@ Partial Public Class WinMain
             oVideoCaptrue.Visibility = Windows.Visibility.Hidden
 
             Me.CanVideoCap.Visibility = Windows.Visibility.Visible
-            ' The camera bar is placed using CanVideo's size, not CanVideoCap's.
-            Canvas.SetTop(Me.CanVideoCap, SystemParameters.PrimaryScreenHeight - CanVideo.Height - 42)
-            Canvas.SetLeft(Me.CanVideoCap, SystemParameters.PrimaryScreenWidth - CanVideo.Width - 2)
+            ' The camera bar is placed by its own size in the lower right corner.
+            Canvas.SetTop(Me.CanVideoCap, SystemParameters.PrimaryScreenHeight - CanVideoCap.Height - 42)
+            Canvas.SetLeft(Me.CanVideoCap, SystemParameters.PrimaryScreenWidth - CanVideoCap.Width - 2)
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "捕获视频批注出错")
@@ -598,7 +597,7 @@ Partial Public Class WinMain
     ''' </summary>
     Private Sub ScrPage_GetVB(ByVal bitmap As System.Drawing.Bitmap) Handles oScrCut.GetVB
 
-        Dim bmapSource As System.Windows.Media.Imaging.BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(bitmap.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+        Dim bmapSource As System.Windows.Media.Imaging.BitmapSource = GetBitmapSourceFromBitmap(bitmap)
         Dim oImage As InkCanImage = CuPage.AddInkImage(bmapSource)
         oImage.DefaultDrawingAttributes.FitToCurve = CuPage.BackInkCan0.DefaultDrawingAttributes.FitToCurve
         oImage.DefaultDrawingAttributes.IgnorePressure = CuPage.BackInkCan0.DefaultDrawingAttributes.IgnorePressure

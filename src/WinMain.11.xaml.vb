@@ -21,15 +21,15 @@ Partial Public Class WinMain
                 '1028多笔 左笔在Move   1031 多笔 右笔在Move 1034 3笔在Move 1037 4笔在Move 1040 5笔在Move
                 '1029多笔 左笔在Up     1032 多笔 右笔在Up   1035 3笔在Up   1038 4笔在Up   1041 5笔在Up
                 Dim x As Short = msg - 1027 '0-17   0-1多笔 左笔在Down 右笔在Down,2-3 3笔在Down
-                ' Codes are read in pairs: an even offset adds a point for pen x \ 2, and an odd
-                ' offset lifts that pen. For example, 1031 gives x = 4, which is pen 2 adding a
-                ' point, and 1032 gives x = 5, which lifts pen 2. Offsets 0 to 17 give pens 0 to
-                ' 8, so mPenDownState and mPenStrokes need at least nine entries.
-                Dim i As Short = x \ 2
-                Select Case x And 1
-                    Case 0
+                ' Codes come in threes per pen x \ 3: down and move add a point, up lifts the pen.
+                ' For example, 1031 gives x = 4, which is pen 1 moving, and 1032 gives x = 5,
+                ' which lifts pen 1. Offsets 0 to 17 give pens 0 to 5, so mPenDownState and
+                ' mPenStrokes need at least six entries.
+                Dim i As Short = x \ 3
+                Select Case x Mod 3
+                    Case 0, 1
                         ' The first point after a lift starts a new stroke. Later points extend it
-                        ' until the odd code for the same pen arrives. A lift with no earlier
+                        ' until the up code for the same pen arrives. A lift with no earlier
                         ' point only clears the flag.
                         If Not mPenDownState(i) Then
                             Dim sc As New StylusPointCollection
@@ -61,13 +61,13 @@ Partial Public Class WinMain
                             sc.Add(New StylusPoint(xL, yT))
                             mPenStrokes(i).StylusPoints.Add(sc)
                         End If
-                    Case 1
+                    Case 2
                         mPenDownState(i) = False
                 End Select
             End If
             If CuPage.CuMode = opMode.multipen And msg >= 1057 And msg <= 1076 Then
                 Dim x As Short = msg - 1057
-                ' Eraser codes use the same pairing. Offsets 0 to 19 give erasers 0 to 9, so
+                ' Eraser codes come in pairs. Offsets 0 to 19 give erasers 0 to 9, so
                 ' mEraserDownState needs at least ten entries.
                 Dim i As Short = x \ 2
                 Select Case x And 1
@@ -522,12 +522,12 @@ Partial Public Class WinMain
         Dim scrWindowLeft As Integer = -cyBorder
         Dim scrWindowTop As Integer = -cxBorder
         ' The size is the screen plus one frame on each side. A 1920 x 1080 screen with frames of
-        ' 4 gives 1928 x 1088, placed at 0, 0.
+        ' 4 gives 1928 x 1088, placed at -4, -4 so the frames lie off screen.
         Dim scrWindowWidth As Integer = scrAllWidth + 2 * cyBorder
         Dim scrWindowHeight As Integer = scrAllHeight + 2 * cxBorder
         '定位窗口
         Dim ret As Integer = New WindowInteropHelper(Me).Handle.ToInt32
-        API.SetWindowPos(ret, -1, 0, 0, scrWindowWidth, scrWindowHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
+        API.SetWindowPos(ret, -1, scrWindowLeft, scrWindowTop, scrWindowWidth, scrWindowHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
     End Sub
     '显示左屏区域
     Private Sub ShowLeftScreen()

@@ -73,11 +73,12 @@ Partial Public Class WinMain
                         frmx.Cursor = System.Windows.Input.Cursors.Wait
                         System.Windows.Forms.Application.DoEvents()
                         ArrPages = New ArrayList()
-                        Dim stream As New FileStream(tFileName, FileMode.Open)
-                        Dim bs As New Binary.BinaryFormatter()
-                        bs.Binder = New CustomizedBinder() ' áp dụng chuyển đổi từ binder này
-                        Dim ArrY As ArrayList = bs.Deserialize(stream)
-                        stream.Close()
+                        Dim ArrY As ArrayList
+                        Using stream As New FileStream(tFileName, FileMode.Open)
+                            Dim bs As New Binary.BinaryFormatter()
+                            bs.Binder = New CustomizedBinder() ' áp dụng chuyển đổi từ binder này
+                            ArrY = bs.Deserialize(stream)
+                        End Using
                         CuPageIndex = 0
                         iPageNumber = 0
                         ClearLBPageShot()
@@ -332,7 +333,8 @@ Partial Public Class WinMain
                             CuPage = newPg
                             ShowPage(PageCount - 1, False)
                             tbPages.Foreground = Windows.Media.Brushes.White
-                            Dim newImage = CuPage.AddInkImage(Interop.Imaging.CreateBitmapSourceFromHBitmap(imgs(i).GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions)) ' thêm vào canvas
+                            Dim newImage = CuPage.AddInkImage(GetBitmapSourceFromBitmap(imgs(i))) ' thêm vào canvas
+                            imgs(i).Dispose()
                             Dim op01 = Canvas.GetLeft(newImage)
                             Dim op02 = Canvas.GetTop(newImage)
                             Canvas.SetLeft(newImage, CuPage.BeginOP.X + op01)
@@ -398,7 +400,8 @@ Partial Public Class WinMain
                             CuPage = newPg
                             ShowPage(PageCount - 1, False)
                             tbPages.Foreground = Windows.Media.Brushes.White
-                            Dim newImage = CuPage.AddInkImage(Interop.Imaging.CreateBitmapSourceFromHBitmap(imgs(i).GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions)) ' thêm vào canvas
+                            Dim newImage = CuPage.AddInkImage(GetBitmapSourceFromBitmap(imgs(i))) ' thêm vào canvas
+                            imgs(i).Dispose()
                             Dim op01 = Canvas.GetLeft(newImage)
                             Dim op02 = Canvas.GetTop(newImage)
                             Canvas.SetLeft(newImage, CuPage.BeginOP.X + op01)

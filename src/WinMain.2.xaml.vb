@@ -21,7 +21,7 @@ Partial Public Class WinMain
     ''' <summary>
     ''' Runs the menu action named by miTag. The tag is lowered once here, so callers may pass any
     ''' casing of the lower-case tags below. Any exception from an action is caught by the outer Try
-    ''' and dropped without a message, and the remaining steps of that action are skipped.
+    ''' and shown, and the remaining steps of that action are skipped.
     ''' </summary>
     Public Sub DoMenuItem(ByVal miTag As String)
 
@@ -426,8 +426,9 @@ Partial Public Class WinMain
 
                 Case "write"
                     Try
-                        Dim ProcList As Process() = Process.GetProcessesByName("hsxls.exe")
-                        If ProcList.Length > 1 Then
+                        ' A running helper is left as it is.
+                        Dim ProcList As Process() = Process.GetProcessesByName("hsxls")
+                        If ProcList.Length > 0 Then
 
                         Else
                             Dim myprocess As Process = New Process()
@@ -449,8 +450,8 @@ Partial Public Class WinMain
 
                 Case "recond"
                     Try
-                        Dim ProcList As Process() = Process.GetProcessesByName("tbRecorder.exe")
-                        If ProcList.Length > 1 Then
+                        Dim ProcList As Process() = Process.GetProcessesByName("tbRecorder")
+                        If ProcList.Length > 0 Then
 
                         Else
                             Dim myprocess As Process = New Process()
@@ -748,17 +749,17 @@ Partial Public Class WinMain
                     SaveSettingsC("language", "japanese")
                     Call Application.ChangeLanguage(strLang)
 
-                Case "german "
+                Case "german"
                     strLang = "german"             'change lang
                     SaveSettingsC("language", "german")
                     Call Application.ChangeLanguage(strLang)
 
-                Case "Korean "
+                Case "korean"
                     strLang = "Korean"             'change lang
                     SaveSettingsC("language", "Korean")
                     Call Application.ChangeLanguage(strLang)
 
-                Case "Vietnamese"       'vietnamese language UI change
+                Case "vietnamese"       'vietnamese language UI change
                     strLang = "Vietnamese"             'change lang
                     SaveSettingsC("language", "Vietnamese")
                     Call Application.ChangeLanguage(strLang)
@@ -766,6 +767,7 @@ Partial Public Class WinMain
 
             End Select
         Catch ex As Exception
+            MessageBox.Show(ex.Message, OemInfo.AppTitle)
         End Try
     End Sub
 #End Region

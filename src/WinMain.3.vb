@@ -33,24 +33,26 @@ Partial Public Class WinMain
 
                     Msg.Topmost = True
                     Msg.Show()
+                    ' A failed write closes the file and the tip; the error goes on to the caller.
+                    Try
+                        Dim ArrPagesOne As ArrayList
+                        Dim HpagesAll As New ArrayList
 
-                    Dim ArrPagesOne As ArrayList
-                    Dim HpagesAll As New ArrayList
+                        For i As Int16 = 0 To ArrPages.Count - 1
+                            ArrPagesOne = getPageList(i)
+                            HpagesAll.Add(ArrPagesOne)
+                        Next
 
-                    For i As Int16 = 0 To ArrPages.Count - 1
-                        ArrPagesOne = getPageList(i)
-                        HpagesAll.Add(ArrPagesOne)
-                    Next
-
-                    Dim bf As New BinaryFormatter
-                    bf.Binder = New CustomizedBinder
-                    Dim fs As New FileStream(fn, FileMode.Create)
-
-                    bf.Serialize(fs, HpagesAll)
-
-                    fs.Close()
-                    CuFileNm = fn
-                    Msg.Close()
+                        Dim bf As New BinaryFormatter
+                        bf.Binder = New CustomizedBinder
+                        Using fs As New FileStream(fn, FileMode.Create)
+                            bf.Serialize(fs, HpagesAll)
+                        End Using
+                        CuFileNm = fn
+                        bolEdited = False
+                    Finally
+                        Msg.Close()
+                    End Try
 
                 Case "ppt", "pptx"
                     Try
@@ -98,6 +100,7 @@ Partial Public Class WinMain
                         GC.Collect()
 
                         CuFileNm = fn
+                        bolEdited = False
                         Msg.Close()
                     Catch ex As Exception
                         Dim tempstr As String = ex.ToString
@@ -160,6 +163,7 @@ Partial Public Class WinMain
                         wordApp.Quit()
                         If System.Runtime.InteropServices.Marshal.IsComObject(wordApp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(wordApp)
                         wordApp = Nothing
+                        bolEdited = False
 
                         Msg.Close()
 
@@ -177,6 +181,7 @@ Partial Public Class WinMain
 
 
                 Case "pdf"
+                    Dim pdfStream As FileStream = Nothing
                     Try
                         Msg.Topmost = True
                         Msg.Show()
@@ -184,7 +189,8 @@ Partial Public Class WinMain
                         Msg.Cursor = Cursors.Wait
 
                         Dim document = New iTextSharp.text.Document()
-                        iTextSharp.text.pdf.PdfWriter.GetInstance(document, New FileStream(fn, FileMode.Create))
+                        pdfStream = New FileStream(fn, FileMode.Create)
+                        iTextSharp.text.pdf.PdfWriter.GetInstance(document, pdfStream)
 
 
                         document.SetPageSize(New iTextSharp.text.Rectangle(SystemParameters.PrimaryScreenWidth + 40, SystemParameters.PrimaryScreenHeight + 40))
@@ -217,8 +223,11 @@ Partial Public Class WinMain
 
 
                         CuFileNm = fn
+                        bolEdited = False
                         Msg.Close()
                     Catch ex As Exception
+                        ' The unfinished file is let go, so it can be written again or deleted.
+                        If pdfStream IsNot Nothing Then pdfStream.Close()
                         Msg.Close()
                         MsgBox(ex.Message)
                     End Try
@@ -227,7 +236,8 @@ Partial Public Class WinMain
             End Select
 
         End If
-        bolEdited = False
+        ' Each format marks the document saved once its file is written; a cancelled dialog or
+        ' a failed save leaves it unsaved.
 
     End Sub
 
@@ -277,7 +287,7 @@ Partial Public Class WinMain
             If Result = 2 Then
                 Exit Sub
             End If
-            fname = (Dia.FileName).ToLower
+            fname = Dia.FileName
 
         End If
 

@@ -16,7 +16,7 @@ Partial Public Class WinMain
         Dim hProcesses As Process()
         Dim winCommonfiles As String = My.Computer.FileSystem.SpecialDirectories.ProgramFiles
 
-        hProcesses = Process.GetProcessesByName("TabTip.exe")
+        hProcesses = Process.GetProcessesByName("TabTip")
         If hProcesses.Length > 0 Then
             Return False
         End If
@@ -31,8 +31,8 @@ Partial Public Class WinMain
             End Try
         Else
             ' This branch runs only when the first path is missing. It drops everything from the
-            ' last '(' in the Program Files path and looks again under what remains.
-            winCommonfiles = winCommonfiles.Substring(0, winCommonfiles.LastIndexOf("("))
+            ' last '(' in the Program Files path, if there is one, and looks again under what remains.
+            If winCommonfiles.LastIndexOf("(") > 0 Then winCommonfiles = winCommonfiles.Substring(0, winCommonfiles.LastIndexOf("("))
             Dim ostabpath As String = winCommonfiles & "\Common Files\Microsoft Shared\Ink\TabTip.exe"
 
             If My.Computer.FileSystem.FileExists(ostabpath) Then
@@ -236,12 +236,12 @@ Partial Public Class WinMain
             Else
                 Dim i As Short
                 Sv2P.ScrollToTop()
-                photos.Clear()
                 If PageId.Text = 1 Then
                     Exit Sub
                 Else
                     PageId.Text = PageId.Text - 1
                 End If
+                photos.Clear()
 
                 ' StrNum takes a zero-based page, hence PageId minus 1.
                 For i = 0 To 9
@@ -264,15 +264,16 @@ Partial Public Class WinMain
             Else
 
                 Sv2P.ScrollToTop()
-                photos.Clear()
 
                 ' Local results come in pages of 10, and page Num + 1 holds the NumMod left over.
-                ' For example, Num = 2 and NumMod = 3 show 10, 10 and 3 items.
-                If PageId.Text = Num + 1 Then
+                ' For example, Num = 2 and NumMod = 3 show 10, 10 and 3 items. On the last page
+                ' the shown pictures stay.
+                If PageId.Text = Num + 1 OrElse (NumMod = 0 AndAlso PageId.Text = Num) Then
                     Exit Sub
                 Else
                     PageId.Text = PageId.Text + 1
                 End If
+                photos.Clear()
 
                 If PageId.Text = Num + 1 Then
                     ' With no remainder there is no extra page, so the index steps back.
@@ -485,7 +486,7 @@ Partial Public Class WinMain
         Dim idata As System.Windows.Forms.IDataObject = System.Windows.Forms.Clipboard.GetDataObject()
         If idata IsNot Nothing AndAlso idata.GetDataPresent(System.Windows.Forms.DataFormats.Bitmap) Then
             Dim Dbitmap As System.Drawing.Bitmap = CType(idata.GetData(System.Windows.Forms.DataFormats.Bitmap), System.Drawing.Bitmap)
-            Dim Wbitmap As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(Dbitmap.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+            Dim Wbitmap As BitmapSource = GetBitmapSourceFromBitmap(Dbitmap)
             Return Wbitmap
         Else
             Return Nothing
@@ -600,7 +601,10 @@ Partial Public Class WinMain
     End Function
 
     Public Function GetBitmapSourceFromBitmap(ByVal Dbitmap As System.Drawing.Bitmap) As BitmapSource
-        Dim Wbitmap As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(Dbitmap.GetHbitmap(), IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+        ' The copy owns its pixels, so the GDI bitmap made for it is deleted at once.
+        Dim hBitmap As IntPtr = Dbitmap.GetHbitmap()
+        Dim Wbitmap As BitmapSource = System.Windows.Interop.Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, Int32Rect.Empty, BitmapSizeOptions.FromEmptyOptions())
+        API.DeleteObject(hBitmap)
         Return Wbitmap
     End Function
     Public Sub AddNewPage(Optional ByVal CurBG As ModMain.BgMode = BgMode.BgWhite, Optional ByVal Flag As Integer = 0)

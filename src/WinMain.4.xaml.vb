@@ -22,6 +22,7 @@ Partial Public Class WinMain
         Try
             Dim powerpointApp As Object
             Dim presentation As Object
+            Dim exportFailed As Boolean
             Dim SaveFolder = IO.Path.Combine(System.Windows.Forms.Application.StartupPath, "ConvertToImage")
             Try
                 'late binding here so I don't have to add a reference to PowerPoint
@@ -42,6 +43,7 @@ Partial Public Class WinMain
                     powerpointApp.Quit()
                 End If
                 System.Windows.MessageBox.Show("Create PowerPoint Object failed", "Error", System.Windows.MessageBoxButton.OK)
+                exportFailed = True
             End Try
             Dim objProcess As Process
             ' This runs whether or not the export succeeded, and it ends every process named
@@ -51,6 +53,9 @@ Partial Public Class WinMain
                     objProcess.Kill()
                 End If
             Next
+            ' A failed export gives no slides, whatever the folder holds, so the caller keeps its
+            ' document.
+            If exportFailed Then Return New Bitmap() {}
             Dim PFiles() As String = IO.Directory.GetFiles(SaveFolder,
                                             "*.jpg", IO.SearchOption.AllDirectories)    '后缀名
 
@@ -60,17 +65,18 @@ Partial Public Class WinMain
             ReDim ArrAllPics(PFiles.Length - 1)
             For j As Integer = 0 To PFiles.Length - 1
                 Dim equn As String = PFiles(j)
-                Dim fs As FileStream = File.OpenRead(equn)
-                Dim img As Bitmap = New Bitmap(fs)
-                ' Each slide is stretched to the screen size less 40 wide and 80 high, with no
-                ' regard for its aspect ratio. A 1920x1080 screen gives 1880x1000 images.
-                Dim SmallImg As Bitmap = New Bitmap(ScrW - 40, ScrH - 80, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-                Dim g As Graphics = Graphics.FromImage(SmallImg)
-                g.DrawImage(img, 0, 0, CSng(ScrW - 40), CSng(ScrH - 80))
+                Using fs As FileStream = File.OpenRead(equn)
+                    Dim img As Bitmap = New Bitmap(fs)
+                    ' Each slide is stretched to the screen size less 40 wide and 80 high, with no
+                    ' regard for its aspect ratio. A 1920x1080 screen gives 1880x1000 images.
+                    Dim SmallImg As Bitmap = New Bitmap(ScrW - 40, ScrH - 80, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+                    Dim g As Graphics = Graphics.FromImage(SmallImg)
+                    g.DrawImage(img, 0, 0, CSng(ScrW - 40), CSng(ScrH - 80))
 
-                ArrAllPics(j) = SmallImg
-                fs.Close()
-                fs.Dispose()
+                    ArrAllPics(j) = SmallImg
+                    g.Dispose()
+                    img.Dispose()
+                End Using
             Next
         Catch ex As Exception
             ' The exception is wrapped with its ToString text, so callers always see a plain
@@ -82,16 +88,16 @@ Partial Public Class WinMain
 
     Private Sub convertPPTToImage(ByRef BitMCol As String())
 
-        ' For each name, this scans back for the nearest earlier name whose number is not
-        ' larger and swaps the name into the slot just after it. Equal numbers stop the scan.
+        ' An insertion sort: each name moves back past the earlier names with larger numbers,
+        ' which shift up one slot, and stops after the nearest one whose number is not larger.
         For i As Integer = 1 To BitMCol.Length - 1
-            For k As Integer = i - 1 To 0 Step -1
-                If (Compare(BitMCol(i), BitMCol(k))) Then
-                    Dim BitM As String = BitMCol(i)
-                    BitMCol(i) = BitMCol(k + 1)
+            Dim BitM As String = BitMCol(i)
+            For k As Integer = i - 1 To -1 Step -1
+                If k < 0 OrElse Compare(BitM, BitMCol(k)) Then
                     BitMCol(k + 1) = BitM
                     Exit For
                 End If
+                BitMCol(k + 1) = BitMCol(k)
             Next
         Next
     End Sub
@@ -204,15 +210,17 @@ Partial Public Class WinMain
                     System.Windows.Controls.Canvas.SetTop(CanImage, CuPage.BeginOP.Y + EmfT)
                     CuPage.NewCmdCls.RecImgCan(CuPage.myDrapCan0, CanImage, CuPage.BeginOP.X + EmfL, CuPage.BeginOP.Y + EmfT)
                 End If
+                ' Each page and its rectangle are released once the page is copied.
+                Marshal.ReleaseComObject(m_AcroPage)
+                Marshal.ReleaseComObject(m_AcroRect)
             Next i
 
             ' Close the document.
             m_AcroApp.Close()
 
-            ' Release the COM objects.
-            Marshal.ReleaseComObject(m_AcroPage)
-            Marshal.ReleaseComObject(m_AcroRect)
+            ' Release the document.
             Marshal.ReleaseComObject(m_AcroApp)
+            m_AcroApp = Nothing
 
             ' After the COM objects are released, every process named Acrobat is ended.
             Dim allProc As Process() = Process.GetProcesses()
@@ -223,6 +231,8 @@ Partial Public Class WinMain
             Next
 
         Catch ex As Exception
+            ' A failure on the way still closes and releases the document.
+            If m_AcroApp IsNot Nothing Then m_AcroApp.Close() : Marshal.ReleaseComObject(m_AcroApp)
             Throw New Exception(ex.ToString())
         End Try
 

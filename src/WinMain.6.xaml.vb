@@ -31,15 +31,20 @@ Partial Public Class WinMain
             Dim hIconS As IntPtr = IntPtr.Zero
 
             Dim iconCount As Integer = ExtractIconEx(lpszFilePath, nIndex, hIconL, hIconS, 1)
+            DestroyIcon(hIconL) : DestroyIcon(hIconS)
             Dim outdir As System.String = My.Application.Info.DirectoryPath
             Dim lpszFile2 = ofd.FileName
             Dim strName = lpszFile2.Substring(lpszFile2.LastIndexOf("\") + 1)
             ' Drops the four-character ".exe", so "paint.exe" becomes "paint" and its icon is
             ' saved as Icon\paint.ico under the application folder.
             Dim strName0 = strName.Remove(strName.Length - 4)
-            ' Extracts the first icon of the file. Only the large one is saved.
+            ' Extracts the first icon of the file. Only the large one is saved, from a copy, so both
+            ' handles are destroyed at once. A program without an icon is not added: the tool menu
+            ' lists an exe only with its icon (see initToolMenu).
             ExtractIconEx(lpszFilePath, 0, hIconL, hIconS, 1)
-            myicon = System.Drawing.Icon.FromHandle(hIconL)
+            If hIconL = IntPtr.Zero Then Exit Sub
+            myicon = System.Drawing.Icon.FromHandle(hIconL).Clone()
+            DestroyIcon(hIconL) : DestroyIcon(hIconS)
             ' Does nothing when both the icon file and the list entry already exist, so picking
             ' the same program again adds no second menu item.
             If Not My.Computer.FileSystem.FileExists(outdir + "\Icon\" & strName0 & ".ico") Or Not strAList.Contains(lpszFile2) Then
@@ -157,8 +162,8 @@ Partial Public Class WinMain
         Dim tag = menu.Tag.ToString
         For Each stra In strAList
             ' The tag holds only the file name with its extension, so list entries are matched by
-            ' substring.
-            If stra.Contains(tag) Then
+            ' their file name.
+            If IO.Path.GetFileName(stra) = tag Then
                 strAList.Remove(stra)
                 Dim mn As MenuItem
                 Select Case CurToorBarIdx
@@ -186,9 +191,9 @@ Partial Public Class WinMain
         Dim mn As MenuItem = CType(sender, MenuItem)
         Dim tag = mn.Tag.ToString
         For Each stra In strAList
-            ' Matching is by substring of the full path, so every listed path that contains the
-            ' menu item's file name is started.
-            If stra.Contains(tag) Then
+            ' Matching is by the file name of the full path, so every listed path with the menu
+            ' item's file name is started.
+            If IO.Path.GetFileName(stra) = tag Then
                 ' Turned off so the launched program's window can appear above this one.
                 Topmost = False
                 Dim pss As New Process

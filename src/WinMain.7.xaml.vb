@@ -96,7 +96,7 @@ Partial Public Class WinMain
     End Sub
 
     Private Sub MenuItem_ClickTB(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        ' Every exception is swallowed; a failure in a case also skips DoMenuItem at the end.
+        ' Every exception is shown; a failure in a case also skips DoMenuItem at the end.
         Try
             Dim mi As MenuItem = DirectCast(sender, MenuItem)
 
@@ -305,7 +305,7 @@ L:
             DoMenuItem(mi.Tag)
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, OemInfo.AppTitle)
         End Try
 
 

@@ -22,11 +22,12 @@ Partial Public Class WinMain
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function LoadUserInfo(ByVal UserName As String, ByVal XmlPath As String) As UserInfo
-        ' The file is read only on the first call. Later calls search the document in memory,
-        ' including changes made by the other methods, without rereading XmlPath.
+        ' The file is read only on the first call that loads it. Later calls search the document in
+        ' memory, including changes made by the other methods, without rereading XmlPath.
         If oXmlDocument Is Nothing Then
-            oXmlDocument = New System.Xml.XmlDocument
-            oXmlDocument.Load(XmlPath)
+            Dim doc As New System.Xml.XmlDocument
+            doc.Load(XmlPath)
+            oXmlDocument = doc
         End If
         '遍历XmlDox
         Dim oXn As System.Xml.XmlNode
@@ -288,8 +289,9 @@ Partial Public Class WinMain
         ' ArrayList.Remove drops only the first equal entry and does nothing if there is none.
         oNameList.Remove(UserName)
         If oXmlDocument Is Nothing Then
-            oXmlDocument = New System.Xml.XmlDocument
-            oXmlDocument.Load(XmlPath)
+            Dim doc As New System.Xml.XmlDocument
+            doc.Load(XmlPath)
+            oXmlDocument = doc
         End If
         '遍历XmlDox
         Dim oXn As System.Xml.XmlNode

@@ -264,15 +264,20 @@ Partial Public Class WinMain
                 DlgWin.Cursor = Input.Cursors.Wait
 
                 Dim filepath As String = VisualtoXps(iFrom, iTo, TranFrmGrp)
+                DlgWin.Close()
+                ' VisualtoXps gives Nothing when the pages could not be written: the Catch below says so.
+                If filepath Is Nothing Then Throw New IOException("The pages could not be prepared for printing.")
                 Dim paths As XpsDocument = New XpsDocument(filepath, FileAccess.Read)
                 Dim docSequence As FixedDocumentSequence = paths.GetFixedDocumentSequence()
-                DlgWin.Close()
                 pd.PrintDocument(docSequence.DocumentPaginator, OemInfo.AppTitle & " Print Document_" & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second)
+                ' The pages have gone to the printer: the temporary file is closed and removed.
+                paths.Close()
+                File.Delete(filepath)
             End If
             Me.Visibility = Windows.Visibility.Visible
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, OemInfo.AppTitle)
         End Try
     End Sub
 
@@ -376,7 +381,7 @@ Partial Public Class WinMain
     Public Sub DelPage(ByVal idx As Int16)
         Dim CPg As PageNormal
         CPg = ArrPages.Item(idx)
-        CuPage.PageClearVideo()
+        CPg.PageClearVideo()
         ArrPages.RemoveAt(idx)
         CPg = Nothing
 

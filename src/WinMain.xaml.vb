@@ -45,6 +45,9 @@ Partial Public Class WinMain
     <DllImport("shell32.dll")> _
     Public Shared Function ExtractIconEx(ByVal lpszFile As String, ByVal niconIndex As Integer, ByRef phiconLarge As IntPtr, ByRef phiconSmall As IntPtr, ByVal nIcons As Integer) As Integer
     End Function
+    <DllImport("user32.dll")> _
+    Public Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
+    End Function
 
 #Region "global param declare"
 
@@ -107,8 +110,8 @@ Partial Public Class WinMain
 #Region "HookPen&Eraser"
 #Region "Mouse Driven"
     ''' <summary>
-    ''' A pen number worked out from the message codes runs 0 to 8. Any array indexed by it needs
-    ''' MAXPENCOUNT slots, that is, upper bound 8.
+    ''' A pen number worked out from the message codes runs 0 to 5, within the MAXPENCOUNT slots
+    ''' (upper bound 8) of any array indexed by it.
     ''' </summary>
     Private mPenDownState() As Boolean   '用于设置当时的Flag 可以用在MouseMove中
     Private mPenStrokes() As Stroke

@@ -39,13 +39,11 @@ Public Class spCircle2
         Get
             '------------------------đoạn code xác định các nét vẽ
             Dim gmtCircle As New EllipseGeometry()
-            ' Half of Dist2Point between the two ends. The radius is not rounded, unlike the
-            ' centre below.
+            ' Half of Dist2Point between the two ends.
             Dim r As Double = Dist2Point(Pt(0), Pt(1)) / 2
-            ' CShort rounds the midpoint to whole units, taking halves to the even number. Ends
-            ' (10,10) and (15,20) give centre (12,15), not (12.5,15). A midpoint outside -32768 to
-            ' 32767 makes CShort throw an OverflowException.
-            Dim ctr As Point = New Point(CShort((Pt(1).X + Pt(0).X) / 2), CShort((Pt(1).Y + Pt(0).Y) / 2))
+            ' The centre is the exact midpoint, so the circle passes through both ends: (10,10)
+            ' and (15,20) give centre (12.5,15).
+            Dim ctr As Point = New Point((Pt(1).X + Pt(0).X) / 2, (Pt(1).Y + Pt(0).Y) / 2)
             gmtCircle.Center = ctr
             gmtCircle.RadiusX = r
             gmtCircle.RadiusY = r

@@ -119,7 +119,8 @@ Public Class spCircle3
                 Return New Point(x, y)
             End If
         End If
-
+        ' Points on one line have no circle through them: the circle is drawn on p1-p3 instead.
+        Return New Point((x1 + x3) / 2, (Y1 + y3) / 2)
     End Function
     ''' <summary>
     ''' Handles are re-centred before they are shown, so they match points that changed while
@@ -187,6 +188,7 @@ Public Class spCircle3
         Me.RenderTransform = rotater
         Ctr1.RenderTransform = rotater
         Ctr2.RenderTransform = rotater
+        Ctr3.RenderTransform = rotater
     End Sub
     Private Sub ctr_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
         bolMoving = True

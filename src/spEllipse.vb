@@ -137,6 +137,7 @@ Public Class spEllipse
         Ctr1.RenderTransform = r
         Ctr2.RenderTransform = r
         Ctr3.RenderTransform = r
+        Ctr4.RenderTransform = r
     End Sub
 
     Private Sub ctr_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)

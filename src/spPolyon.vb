@@ -204,6 +204,9 @@ Public Class spPolyon
         Me.RenderTransform = r
         Ctr1.RenderTransform = r
         Ctr2.RenderTransform = r
+        Ctr3.RenderTransform = r
+        Ctr4.RenderTransform = r
+        Ctr5.RenderTransform = r
     End Sub
     Private Sub ctr_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         ' Nếu click vào control thì cho vẽ và di chuyển control đó

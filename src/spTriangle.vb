@@ -143,6 +143,7 @@ Public Class spTriangle
         Me.RenderTransform = rotater
         Ctr1.RenderTransform = rotater
         Ctr2.RenderTransform = rotater
+        Ctr3.RenderTransform = rotater
     End Sub
     Private Sub ctr_PreviewMouseLeftButtonDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
         bolMoving = True

@@ -84,13 +84,22 @@ Public Class DocumentTests
         Finally
             stream.Close()
         End Try
+
+        ' A file that names a type no document holds is not read either.
+        Dim other As New BinaryFormatter
+        Using fs As New FileStream(fn, FileMode.Create)
+            other.Serialize(fs, New ArrayList From {New Hashtable From {{"a", 1}}})
+        End Using
+        Using fs As New FileStream(fn, FileMode.Open)
+            Assert.Throws(Of SerializationException)(Function() bs.Deserialize(fs))
+        End Using
     End Sub
 
     <Fact>
     Public Sub RecordsWrittenUnderAnotherAssemblyNameBindToThisProgram()
         Dim b As New CustomizedBinder
         Assert.Same(GetType(SeLine), b.BindToType("OldShow, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null", "OldShow.SeLine"))
-        Assert.Null(b.BindToType("mscorlib", "System.Collections.ArrayList"))
+        Assert.Same(GetType(ArrayList), b.BindToType("mscorlib", "System.Collections.ArrayList"))
     End Sub
 
 End Class

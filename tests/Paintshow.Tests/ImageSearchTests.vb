@@ -154,21 +154,30 @@ Public Class ImageSearchTests
     End Sub
 
     <Fact>
-    Public Sub KeywordWithNoMatchRaisesTheFailureTip()
+    Public Sub KeywordWithNoMatchOrNoUsableKeyRaisesTheFailureTip()
         mBalance("k1") = 100
         Configure(0, "k1")
         Dim r As Run = Search("zebra")
         Assert.True(r.FailTip)
         Assert.Empty(r.Done)
+
+        ' Once the only key is spent, every try is used up without a key to search with.
+        mBalance("spent") = 0
+        Configure(0, "spent")
+        r = Search("apple")
+        Assert.True(r.FailTip)
+        Assert.Empty(r.Done)
     End Sub
 
     <Fact>
-    Public Sub TenKeysAreTried()
+    Public Sub TheOneUsableKeyOfTenIsFound()
         Dim keys = Enumerable.Range(0, 10).Select(Function(i) "k" & i).ToArray()
-        For Each k In keys
-            mBalance(k) = 100
-        Next
+        mBalance("k7") = 100
         Configure(0, keys)
+        For i As Short = 0 To 9
+            If i <> 7 Then NorvavanBSearchImage.gBSearchConfig.Set_accountKey(i, True)
+        Next
+        NorvavanBSearchImage.gBSearchConfig.SaveConfig()
         Assert.Equal(2, Search("apple").Done.Count)
     End Sub
 End Class
