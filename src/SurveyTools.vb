@@ -5,7 +5,7 @@ Imports System.Globalization
 ''' The survey tools the page adds (PageNormal.AddSurveyTool): set squares of 45° and 30°, a
 ''' protractor, a ruler and a level ruler, drawn in code with a centimetre scale.
 ''' AngRot turns the tool: the page passes the angle (degrees) swept since its last pointer move
-''' (PageNormal.7.xaml.vb:462), so each value set is added to the tool's rotation; reading gives
+''' (PageNormal.PrintAndTools.vb), so each value set is added to the tool's rotation; reading gives
 ''' the whole rotation. The page chooses the pivot through RenderTransformOrigin.
 ''' </summary>
 Public MustInherit Class SurveyTool
