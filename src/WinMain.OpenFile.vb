@@ -52,32 +52,32 @@ Partial Public Class WinMain
 
             If My.Computer.FileSystem.FileExists(tFileName) = False Then Exit Sub
             Dim EditType As String
-            Dim frmx As New WinMsgTip
+            Dim DlgWin As New WinMsgTip
             ' The open document comes back when the file cannot be opened.
             Dim oldPages As ArrayList = ArrPages
 
-            frmx.LabTip = OpenDocMessage
+            DlgWin.LabTip = OpenDocMessage
 
             EditType = tFileName.Substring(tFileName.LastIndexOf(".") + 1).ToLower ' La Ext
 
             Select Case EditType
                 Case "pts", "vns", "abu", "eps" ' tệp chương trình riêng
                     Try
-                        frmx.Topmost = True
-                        frmx.Show()
+                        DlgWin.Topmost = True
+                        DlgWin.Show()
 
                         For Each Page As PageNormal In ArrPages
                             Page.PageClearVideo()
                         Next
 
-                        frmx.Cursor = System.Windows.Input.Cursors.Wait
+                        DlgWin.Cursor = System.Windows.Input.Cursors.Wait
                         System.Windows.Forms.Application.DoEvents()
                         ArrPages = New ArrayList()
-                        Dim ArrY As ArrayList
+                        Dim ArrPageLists As ArrayList
                         Using stream As New FileStream(tFileName, FileMode.Open)
                             Dim bs As New Binary.BinaryFormatter()
                             bs.Binder = New CustomizedBinder() ' áp dụng chuyển đổi từ binder này
-                            ArrY = bs.Deserialize(stream)
+                            ArrPageLists = bs.Deserialize(stream)
                         End Using
                         CuPageIndex = 0
                         iPageNumber = 0
@@ -85,8 +85,8 @@ Partial Public Class WinMain
 
                         If ModMain.isMiniToolBar = 1 Then MiniBar.ThumbWin.ClearLBPageShot()
 
-                        For i As Short = 0 To ArrY.Count - 1
-                            RestorePage(ArrY.Item(i))
+                        For i As Short = 0 To ArrPageLists.Count - 1
+                            RestorePage(ArrPageLists.Item(i))
                             CuPageIndex = CuPageIndex + 1
                             iPageNumber = iPageNumber + 1
                         Next
@@ -106,20 +106,20 @@ Partial Public Class WinMain
                         ' lỗi nhập tức là tệp bị sử dụng hoặc hỏng
                         System.Windows.MessageBox.Show(ex.ToString.Replace("Paintshow", OemInfo.AppTitle), "Error", MessageBoxButton.OK)
                     Finally
-                        frmx.Close()
+                        DlgWin.Close()
                     End Try
 
                 Case "xls", "xlsx"
 
                     Try
-                        frmx.Topmost = True
-                        frmx.Show()
+                        DlgWin.Topmost = True
+                        DlgWin.Show()
 
                         For Each Page As PageNormal In ArrPages
                             Page.PageClearVideo()
                         Next
 
-                        frmx.Cursor = System.Windows.Input.Cursors.Wait
+                        DlgWin.Cursor = System.Windows.Input.Cursors.Wait
                         System.Windows.Forms.Application.DoEvents()
                         ArrPages = New ArrayList()
                         CuPageIndex = 0
@@ -190,19 +190,19 @@ Partial Public Class WinMain
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK)
                     Finally
-                        frmx.Close()
+                        DlgWin.Close()
                     End Try
 
                 Case "pdf"
                     Try
-                        frmx.Topmost = True
-                        frmx.Show()
+                        DlgWin.Topmost = True
+                        DlgWin.Show()
 
                         For Each Page As PageNormal In ArrPages
                             Page.PageClearVideo()
                         Next
 
-                        frmx.Cursor = System.Windows.Input.Cursors.Wait
+                        DlgWin.Cursor = System.Windows.Input.Cursors.Wait
                         System.Windows.Forms.Application.DoEvents()
                         ArrPages = New ArrayList()
                         CuPageIndex = 0
@@ -233,7 +233,7 @@ Partial Public Class WinMain
                             oPdfAno_page.CopyToClipboard(oPdfNo_rect, 0, 0, 100)
                             Dim bd As IDataObject = Clipboard.GetDataObject()
                             If bd.GetDataPresent(DataFormats.Bitmap) Then
-                                Dim x As BitmapSource = GetBitmapSourceFromClipboard()
+                                Dim bmpSrc As BitmapSource = GetBitmapSourceFromClipboard()
                                 Dim newPg As New PageNormal
 
                                 newPg.MWin = Me
@@ -262,7 +262,7 @@ Partial Public Class WinMain
                                 CuPage = newPg
                                 ShowPage(PageCount - 1, False)
                                 tbPages.Foreground = Windows.Media.Brushes.White
-                                Dim newImage = CuPage.AddInkImage(x)
+                                Dim newImage = CuPage.AddInkImage(bmpSrc)
                                 newImage.DefaultDrawingAttributes.FitToCurve = CuPage.BackInkCan0.DefaultDrawingAttributes.FitToCurve
                                 newImage.DefaultDrawingAttributes.IgnorePressure = CuPage.BackInkCan0.DefaultDrawingAttributes.IgnorePressure
                                 Dim op01 = Canvas.GetLeft(newImage)
@@ -283,18 +283,18 @@ Partial Public Class WinMain
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(RES("AdobeAcrobat") + " ！")
                     Finally
-                        frmx.Close()
+                        DlgWin.Close()
                     End Try
                 Case "ppt", "pptx"
                     Try
-                        frmx.Topmost = True
-                        frmx.Show()
+                        DlgWin.Topmost = True
+                        DlgWin.Show()
 
                         For Each Page As PageNormal In ArrPages
                             Page.PageClearVideo()
                         Next
 
-                        frmx.Cursor = System.Windows.Input.Cursors.Wait
+                        DlgWin.Cursor = System.Windows.Input.Cursors.Wait
                         System.Windows.Forms.Application.DoEvents()
                         ArrPages = New ArrayList()
                         CuPageIndex = 0
@@ -351,18 +351,18 @@ Partial Public Class WinMain
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK)
                     Finally
-                        frmx.Close()
+                        DlgWin.Close()
                     End Try
                 Case "doc", "docx"
                     Try
-                        frmx.Topmost = True
-                        frmx.Show()
+                        DlgWin.Topmost = True
+                        DlgWin.Show()
 
                         For Each Page As PageNormal In ArrPages
                             Page.PageClearVideo()
                         Next
 
-                        frmx.Cursor = System.Windows.Input.Cursors.Wait
+                        DlgWin.Cursor = System.Windows.Input.Cursors.Wait
                         System.Windows.Forms.Application.DoEvents()
                         ArrPages = New ArrayList()
                         CuPageIndex = 0
@@ -417,7 +417,7 @@ Partial Public Class WinMain
                         ' Tệp bị hỏng.nhập
                         System.Windows.MessageBox.Show(ex.Message, "Error", MessageBoxButton.OK)
                     Finally
-                        frmx.Close()
+                        DlgWin.Close()
                     End Try
             End Select
 

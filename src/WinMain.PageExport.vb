@@ -28,7 +28,6 @@ Partial Public Class WinMain
         If HardwareNotFound Then
             Pg.myDrapCan0.Children.Remove(Pg.visualHost)
         End If
-        Dim Ag As Grid = Pg.myGrid0
         Dim Pcc As Pscs.DragCanvas = Pg.myDrapCan0
         Dim obj As Object
         ' The first child of the drag canvas must be the InkCanvas; otherwise DirectCast throws
@@ -49,8 +48,8 @@ Partial Public Class WinMain
             ' below throws. The picture is converted to a JPEG Bitmap.
             Case ModMain.BgMode.BgImage, ModMain.BgMode.bgImageS
                 obj = Pg.Background
-                Dim xx As ImageBrush = obj
-                Dim bx As Bitmap = PublicCls.BitmapImage2Bitmap(xx.ImageSource, "jpg")
+                Dim ImgBg As ImageBrush = obj
+                Dim bx As Bitmap = PublicCls.BitmapImage2Bitmap(ImgBg.ImageSource, "jpg")
                 Dim sx As SerImage = New SerImage
                 sx.img = bx
                 ArrPage.Add(sx)
@@ -71,10 +70,8 @@ Partial Public Class WinMain
         ' Dispatch is on the exact runtime type name, so derived classes and unlisted types are
         ' skipped without any entry. "Rectangle" and "Ellipse" match the plain WPF shapes.
         For idx As Int32 = 0 To inkC0.Children.Count - 1
-            Dim Str As String
             obj = inkC0.Children(idx)
-            Str = obj.GetType.Name.ToString
-            Select Case Str
+            Select Case obj.GetType.Name
 
                 Case "spLine"
                     Dim sp As spLine = obj
@@ -310,7 +307,7 @@ Partial Public Class WinMain
         ' Starts at 1 because child 0 is the ink canvas, which is stored above.
         For idx As Int32 = 1 To Pcc.Children.Count - 1
             obj = Pcc.Children(idx)
-            Select Case obj.GetType.Name.ToString
+            Select Case obj.GetType.Name
                 Case "InkCanImage"
                     ArrPage.Add(getImageCanList(obj))
                 Case "InkCanVideo"
@@ -460,11 +457,10 @@ Partial Public Class WinMain
             ArrPage.Add("NoStrokes")
         End If
         For idx As Int32 = 0 To inkCI.Children.Count - 1
-            Dim Ansy As Object = inkCI.Children(idx)
-            Dim Str As String = Ansy.GetType.Name.ToString
-            Select Case Str
+            Dim obj As Object = inkCI.Children(idx)
+            Select Case obj.GetType.Name
                 Case "Rectangle"
-                    Dim sp As System.Windows.Shapes.Rectangle = Ansy
+                    Dim sp As System.Windows.Shapes.Rectangle = obj
                     Dim s As SerRectange = New SerRectange
 
                     s.w = sp.Width
@@ -477,7 +473,7 @@ Partial Public Class WinMain
                     s.rady = sp.RadiusY
                     ArrPage.Add(s)
                 Case "Ellipse"
-                    Dim sp As Ellipse = Ansy
+                    Dim sp As Ellipse = obj
                     Dim s As SerEllipse = New SerEllipse
                     s.w = sp.Width
                     s.h = sp.Height
@@ -568,7 +564,7 @@ Partial Public Class WinMain
 
         ' At 96 DPI one device-independent unit is one pixel, so a 1024 by 768 page gives a 1024
         ' by 768 image.
-        Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CInt(intX), CInt(intY), CInt(96), CInt(96), PixelFormats.Pbgra32)
+        Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CInt(intX), CInt(intY), 96, 96, PixelFormats.Pbgra32)
         rtb.Render(Can)
 
         Dim encoder As BitmapEncoder = New PngBitmapEncoder()
@@ -589,7 +585,7 @@ Partial Public Class WinMain
         intY = Can.ActualHeight
         Can.Measure(New System.Windows.Size(Can.ActualWidth, Can.ActualHeight))
         Can.Arrange(New Rect(New System.Windows.Size(Can.ActualWidth, Can.ActualHeight)))
-        Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CInt(intX), CInt(intY), CInt(96), CInt(96), PixelFormats.Pbgra32)
+        Dim rtb As RenderTargetBitmap = New RenderTargetBitmap(CInt(intX), CInt(intY), 96, 96, PixelFormats.Pbgra32)
         rtb.Render(Can)
 
         Dim encoder As BitmapEncoder

@@ -63,11 +63,11 @@ Partial Public Class WinMain
 
                         Msg.Cursor = Cursors.Wait
 
-                        Dim Appword As Object
-                        Appword = CreateObject("PowerPoint.Application")
+                        Dim pptApp As Object
+                        pptApp = CreateObject("PowerPoint.Application")
                         Dim pptpresentation As Object
 
-                        pptpresentation = Appword.Presentations.Add
+                        pptpresentation = pptApp.Presentations.Add
                         Dim slidepic As Object
 
                         Dim DpageOne As PageNormal
@@ -80,13 +80,13 @@ Partial Public Class WinMain
                                 DpageOne.myDrapCan0.Children.Remove(DpageOne.visualHost)
                             End If
 
-                            Dim myDirTemp As String = ExportImage(DpageOne)
-                            If myDirTemp <> "" Then
+                            Dim strImgFile As String = ExportImage(DpageOne)
+                            If strImgFile <> "" Then
                                 slidepic = pptpresentation.Slides.Add(i + 1, 2)
                                 slidepic.Shapes.Title.TextFrame.TextRange.Text = " "
                                 slidepic.Shapes.Item(2).TextFrame.TextRange.Text = " "
 
-                                slidepic.Shapes.AddPicture(myDirTemp, False, True, 0, 0, Appword.Width, Appword.Height)
+                                slidepic.Shapes.AddPicture(strImgFile, False, True, 0, 0, pptApp.Width, pptApp.Height)
                                 i += 1
                             End If
 
@@ -96,7 +96,7 @@ Partial Public Class WinMain
                         Next
 
                         pptpresentation.SaveAs(fn, 1, True)
-                        Appword.Quit()
+                        pptApp.Quit()
                         GC.Collect()
 
                         CuFileNm = fn
@@ -144,11 +144,11 @@ Partial Public Class WinMain
                                 Dpage.myDrapCan0.Children.Remove(Dpage.visualHost)
                             End If
 
-                            Dim myDirTemp As String = ExportImage(Dpage)
+                            Dim strImgFile As String = ExportImage(Dpage)
 
 
-                            If myDirTemp <> "" Then
-                                wordApp.Selection.InlineShapes.AddPicture(myDirTemp, False, True, nullobj)
+                            If strImgFile <> "" Then
+                                wordApp.Selection.InlineShapes.AddPicture(strImgFile, False, True, nullobj)
                                 i += 1
                             End If
 
@@ -206,10 +206,10 @@ Partial Public Class WinMain
                                 Dpage.myDrapCan0.Children.Remove(Dpage.visualHost)
                             End If
 
-                            Dim myDirTemp1 As String = ExportImage(Dpage)
-                            If myDirTemp1 <> "" Then
+                            Dim strImgFile As String = ExportImage(Dpage)
+                            If strImgFile <> "" Then
                                 Thread.Sleep(1000)
-                                Dim image = iTextSharp.text.Image.GetInstance(myDirTemp1)
+                                Dim image = iTextSharp.text.Image.GetInstance(strImgFile)
                                 document.Add(image)
                             End If
 
@@ -284,7 +284,7 @@ Partial Public Class WinMain
             End If
             Dim Result As Int16 = Dia.ShowDialog
 
-            If Result = 2 Then
+            If Result = Forms.DialogResult.Cancel Then
                 Exit Sub
             End If
             fname = Dia.FileName

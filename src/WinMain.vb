@@ -97,10 +97,10 @@ Partial Public Class WinMain
         Try
             Dim myCurrentAssembly As Reflection.Assembly
             myCurrentAssembly = Reflection.Assembly.GetExecutingAssembly()
-            Dim Stemy As IO.Stream = Nothing
+            Dim IcoStream As IO.Stream = Nothing
             ' The icon is read from an embedded resource under this exact name.
-            Stemy = myCurrentAssembly.GetManifestResourceStream("Paintshow.EVTATO.ico")
-            Dim Ico1 As New System.Drawing.Icon(Stemy)
+            IcoStream = myCurrentAssembly.GetManifestResourceStream("Paintshow.EVTATO.ico")
+            Dim Ico1 As New System.Drawing.Icon(IcoStream)
             NotifyIco = New System.Windows.Forms.NotifyIcon()
             NotifyIco.BalloonTipText = OemInfo.AppTitle & " is live"
             NotifyIco.Text = OemInfo.AppTitle
@@ -243,14 +243,14 @@ Partial Public Class WinMain
 
                 Dim pwdth As Double = pd.PrintableAreaWidth '打印机的可印区域
                 Dim pHei As Double = pd.PrintableAreaHeight
-                Dim bScrW As Double
-                bScrW = Math.Max(pwdth, pHei)
+                Dim pMaxSide As Double
+                pMaxSide = Math.Max(pwdth, pHei)
                 Dim TranFrmGrp As New ScaleTransform  '转型组
                 ' Scaling only ever shrinks. The longer printable side is compared with the screen
                 ' width, e.g. 1056 printable against a 1920 screen gives 0.55 on both axes; a
                 ' wider printable area prints at 1.
-                If bScrW < ScrW Then
-                    TranFrmGrp.ScaleX = bScrW / ScrW
+                If pMaxSide < ScrW Then
+                    TranFrmGrp.ScaleX = pMaxSide / ScrW
                     TranFrmGrp.ScaleY = TranFrmGrp.ScaleX
                 Else
                     TranFrmGrp.ScaleX = 1
@@ -267,11 +267,11 @@ Partial Public Class WinMain
                 DlgWin.Close()
                 ' VisualtoXps gives Nothing when the pages could not be written: the Catch below says so.
                 If filepath Is Nothing Then Throw New IOException("The pages could not be prepared for printing.")
-                Dim paths As XpsDocument = New XpsDocument(filepath, FileAccess.Read)
-                Dim docSequence As FixedDocumentSequence = paths.GetFixedDocumentSequence()
+                Dim xpsDoc As XpsDocument = New XpsDocument(filepath, FileAccess.Read)
+                Dim docSequence As FixedDocumentSequence = xpsDoc.GetFixedDocumentSequence()
                 pd.PrintDocument(docSequence.DocumentPaginator, OemInfo.AppTitle & " Print Document_" & Now.Month & Now.Day & Now.Hour & Now.Minute & Now.Second)
                 ' The pages have gone to the printer: the temporary file is closed and removed.
-                paths.Close()
+                xpsDoc.Close()
                 File.Delete(filepath)
             End If
             Me.Visibility = Windows.Visibility.Visible
