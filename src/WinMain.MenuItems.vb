@@ -34,7 +34,7 @@ Partial Public Class WinMain
             Select Case miTag.ToLower
 
                 Case "tooladmin"
-                    Mn_Click()
+                    AddTool()
 
                 Case "tri45"
                     CuPage.AddSurveyTool("tri45")
@@ -268,7 +268,7 @@ Partial Public Class WinMain
                             CuPage.BackInkCan0.DefaultDrawingAttributes.FitToCurve = True
                             CuPage.BackInkCan0.DefaultDrawingAttributes.IgnorePressure = True
                             For Each ox As Object In CuPage.myDrapCan0.Children
-                                Dim stype As String = ox.GetType.Name.ToString
+                                Dim stype As String = ox.GetType.Name
                                 ' Children are matched by type name and reached late-bound through
                                 ' Object. Renaming those classes means their ink quietly keeps its
                                 ' old settings.
@@ -293,7 +293,7 @@ Partial Public Class WinMain
                             CuPage.BackInkCan0.DefaultDrawingAttributes.FitToCurve = False
                             CuPage.BackInkCan0.DefaultDrawingAttributes.IgnorePressure = False
                             For Each ox As Object In CuPage.myDrapCan0.Children
-                                Dim stype As String = ox.GetType.Name.ToString
+                                Dim stype As String = ox.GetType.Name
                                 If stype = "InkCanImage" OrElse stype = "InkCanVideo" Then
                                     ox.DefaultDrawingAttributes.FitToCurve = False
                                     ox.DefaultDrawingAttributes.IgnorePressure = False
@@ -380,7 +380,7 @@ Partial Public Class WinMain
                                             p.Refresh()
                                         End While
 
-                                        API.SetWindowPos(CInt(p.MainWindowHandle), -1, 200, 200, 550, 200, 3)
+                                        API.SetWindowPos(p.MainWindowHandle, -1, 200, 200, 550, 200, 3)
                                     Else
                                     End If
                                 Catch ex As Exception
@@ -413,7 +413,7 @@ Partial Public Class WinMain
                                                 p.Refresh()
                                             End While
 
-                                            API.SetWindowPos(CInt(p.MainWindowHandle), -1, 200, 200, 550, 200, 3)
+                                            API.SetWindowPos(p.MainWindowHandle, -1, 200, 200, 550, 200, 3)
                                         Else
                                         End If
                                     Catch ex As Exception

@@ -12,16 +12,16 @@ Partial Public Class WinMain
 
     Private Function InvokeTabPCKeyboard() As Boolean
         Dim tabpath As String
-        Dim config As String
+        Dim systabpath As String
         Dim hProcesses As Process()
-        Dim winCommonfiles As String = My.Computer.FileSystem.SpecialDirectories.ProgramFiles
+        Dim winProgramFiles As String = My.Computer.FileSystem.SpecialDirectories.ProgramFiles
 
         hProcesses = Process.GetProcessesByName("TabTip")
         If hProcesses.Length > 0 Then
             Return False
         End If
 
-        tabpath = winCommonfiles & "\Common Files\Microsoft Shared\Ink\TabTip.exe"
+        tabpath = winProgramFiles & "\Common Files\Microsoft Shared\Ink\TabTip.exe"
         If My.Computer.FileSystem.FileExists(tabpath) Then
             Try
                 Dim mywork As New Process()
@@ -32,8 +32,8 @@ Partial Public Class WinMain
         Else
             ' This branch runs only when the first path is missing. It drops everything from the
             ' last '(' in the Program Files path, if there is one, and looks again under what remains.
-            If winCommonfiles.LastIndexOf("(") > 0 Then winCommonfiles = winCommonfiles.Substring(0, winCommonfiles.LastIndexOf("("))
-            Dim ostabpath As String = winCommonfiles & "\Common Files\Microsoft Shared\Ink\TabTip.exe"
+            If winProgramFiles.LastIndexOf("(") > 0 Then winProgramFiles = winProgramFiles.Substring(0, winProgramFiles.LastIndexOf("("))
+            Dim ostabpath As String = winProgramFiles & "\Common Files\Microsoft Shared\Ink\TabTip.exe"
 
             If My.Computer.FileSystem.FileExists(ostabpath) Then
                 Try
@@ -43,9 +43,9 @@ Partial Public Class WinMain
                 Catch ex As Exception
                 End Try
             Else
-                config = System.Environment.SystemDirectory & "\TabTip.exe"
+                systabpath = System.Environment.SystemDirectory & "\TabTip.exe"
                 Try
-                    If My.Computer.FileSystem.FileExists(config) Then
+                    If My.Computer.FileSystem.FileExists(systabpath) Then
                         ' The copy is started by bare name, while the check above only looks in
                         ' the system folder.
                         Process.Start("TabTip.exe")
@@ -62,7 +62,7 @@ Partial Public Class WinMain
 
     Private Sub InvokeCommonKeyboard()
 
-        Dim config As String = System.Environment.SystemDirectory & "\osk.exe"
+        Dim oskpath As String = System.Environment.SystemDirectory & "\osk.exe"
 
         Dim hProcesses As Process()
         hProcesses = Process.GetProcessesByName("osk")
@@ -71,7 +71,7 @@ Partial Public Class WinMain
         End If
 
         Try
-            If My.Computer.FileSystem.FileExists(config) Then
+            If My.Computer.FileSystem.FileExists(oskpath) Then
                 Process.Start("osk.exe")
             End If
         Catch ex As Exception
@@ -444,12 +444,12 @@ Partial Public Class WinMain
             System.Threading.Thread.Sleep(500)
             Dim mscr As Pscs.ScreenCapture = New Pscs.ScreenCapture
             Dim img As System.Drawing.Image = mscr.CaptureScreen()
-            Dim bitmap As ImageBrush = New ImageBrush(PublicCls.Bitmap2BitmapImage(img, "png"))
-            bitmap.Stretch = Stretch.Fill
+            Dim bgBrush As ImageBrush = New ImageBrush(PublicCls.Bitmap2BitmapImage(img, "png"))
+            bgBrush.Stretch = Stretch.Fill
             NewPage.myDrapCan0.Background = Brushes.Transparent
             ' Alpha 3 of 255 leaves the ink layer almost invisible over the screenshot.
             NewPage.BackInkCan0.Background = New SolidColorBrush(ColorConverter.ConvertFromString("#03ffffff"))
-            NewPage.Background = bitmap
+            NewPage.Background = bgBrush
             Me.Visibility = Windows.Visibility.Visible
             cbNew.ContextMenu.Visibility = Visibility.Visible
             NewPage.mBgMode = ModMain.BgMode.bgImageS
@@ -467,11 +467,11 @@ Partial Public Class WinMain
             System.Threading.Thread.Sleep(200)
             Dim mscr As Pscs.ScreenCapture = New Pscs.ScreenCapture
             Dim img As System.Drawing.Image = mscr.CaptureScreen()
-            Dim bitmap As ImageBrush = New ImageBrush(PublicCls.Bitmap2BitmapImage(img, "png"))
-            bitmap.Stretch = Stretch.Fill
+            Dim bgBrush As ImageBrush = New ImageBrush(PublicCls.Bitmap2BitmapImage(img, "png"))
+            bgBrush.Stretch = Stretch.Fill
             NewPage.myDrapCan0.Background = Brushes.Transparent
             NewPage.BackInkCan0.Background = New SolidColorBrush(ColorConverter.ConvertFromString("#03ffffff"))
-            NewPage.Background = bitmap
+            NewPage.Background = bgBrush
             MainTB.Visibility = Windows.Visibility.Visible
             NewPage.mBgMode = ModMain.BgMode.bgImageS
         Catch ex As Exception
@@ -486,8 +486,7 @@ Partial Public Class WinMain
         Dim idata As System.Windows.Forms.IDataObject = System.Windows.Forms.Clipboard.GetDataObject()
         If idata IsNot Nothing AndAlso idata.GetDataPresent(System.Windows.Forms.DataFormats.Bitmap) Then
             Dim Dbitmap As System.Drawing.Bitmap = CType(idata.GetData(System.Windows.Forms.DataFormats.Bitmap), System.Drawing.Bitmap)
-            Dim Wbitmap As BitmapSource = GetBitmapSourceFromBitmap(Dbitmap)
-            Return Wbitmap
+            Return GetBitmapSourceFromBitmap(Dbitmap)
         Else
             Return Nothing
         End If
@@ -530,8 +529,6 @@ Partial Public Class WinMain
                 pdfDocPage.CopyToClipboard(pdfDocPageSizeRect, 0, 0, 100)
 
                 Dim pdfiData As System.Windows.Forms.IDataObject = System.Windows.Forms.Clipboard.GetDataObject()
-                Dim iaaa As Object = System.Windows.Clipboard.GetDataObject()
-                Dim iaaa2 As System.Windows.Forms.IDataObject = System.Windows.Forms.Clipboard.GetDataObject()
 
                 ' A page that yields no bitmap leaves its slot in the returned array as Nothing.
                 If pdfiData.GetDataPresent(System.Windows.DataFormats.Bitmap) Then
@@ -567,12 +564,12 @@ Partial Public Class WinMain
                         gr.DrawImage(Dbitmap2, 0, 0)
                         ' Each file is written to the current working directory and is overwritten
                         ' by the next conversion.
-                        Dim jpgName As String = "imaaage" & i.ToString & ".png"
+                        Dim pngName As String = "imaaage" & i.ToString & ".png"
                         docpageItem(i) = Dbitmap4
-                        Dbitmap4.Save(jpgName, System.Drawing.Imaging.ImageFormat.Png)
+                        Dbitmap4.Save(pngName, System.Drawing.Imaging.ImageFormat.Png)
 
                     Finally
-                        If gr IsNot Nothing Then DirectCast(gr, IDisposable).Dispose()
+                        If gr IsNot Nothing Then gr.Dispose()
                     End Try
                     Dbitmap2.Dispose()
                     Dbitmap3.Dispose()
@@ -666,7 +663,7 @@ Partial Public Class WinMain
         ' check before indexing.
         Return (PageList.Count)
     End Function
-    Public Sub ChangeBackMode(Optional ByVal bgmod As ModMain.BgMode = 888)
+    Public Sub ChangeBackMode(Optional ByVal bgmod As ModMain.BgMode = ModMain.BgMode.BgMode_888)
         ' Restoring a stored image sets mBgMode and leaves CuBgMode and the page-count colour
         ' untouched.
         If bgmod = BgMode.BgImage AndAlso (CuPage.CuBgMode <> BgMode.BgImage) AndAlso (CuPage.CuBackImgS IsNot Nothing) Then

@@ -59,13 +59,12 @@ Partial Public Class WinMain
             Dim PFiles() As String = IO.Directory.GetFiles(SaveFolder,
                                             "*.jpg", IO.SearchOption.AllDirectories)    '后缀名
 
-            ' The overload below reorders the paths by the digits in their names, so
+            ' SortByNumber reorders the paths by the digits in their names, so
             ' ArrAllPics follows slide numbering rather than the order GetFiles returns.
-            convertPPTToImage(PFiles)
+            SortByNumber(PFiles)
             ReDim ArrAllPics(PFiles.Length - 1)
             For j As Integer = 0 To PFiles.Length - 1
-                Dim equn As String = PFiles(j)
-                Using fs As FileStream = File.OpenRead(equn)
+                Using fs As FileStream = File.OpenRead(PFiles(j))
                     Dim img As Bitmap = New Bitmap(fs)
                     ' Each slide is stretched to the screen size less 40 wide and 80 high, with no
                     ' regard for its aspect ratio. A 1920x1080 screen gives 1880x1000 images.
@@ -86,18 +85,18 @@ Partial Public Class WinMain
         Return ArrAllPics
     End Function
 
-    Private Sub convertPPTToImage(ByRef BitMCol As String())
+    Private Sub SortByNumber(ByRef strFiles As String())
 
         ' An insertion sort: each name moves back past the earlier names with larger numbers,
         ' which shift up one slot, and stops after the nearest one whose number is not larger.
-        For i As Integer = 1 To BitMCol.Length - 1
-            Dim BitM As String = BitMCol(i)
+        For i As Integer = 1 To strFiles.Length - 1
+            Dim strFile As String = strFiles(i)
             For k As Integer = i - 1 To -1 Step -1
-                If k < 0 OrElse Compare(BitM, BitMCol(k)) Then
-                    BitMCol(k + 1) = BitM
+                If k < 0 OrElse Compare(strFile, strFiles(k)) Then
+                    strFiles(k + 1) = strFile
                     Exit For
                 End If
-                BitMCol(k + 1) = BitMCol(k)
+                strFiles(k + 1) = strFiles(k)
             Next
         Next
     End Sub
@@ -133,26 +132,26 @@ Partial Public Class WinMain
 
     Public Sub pdfToImage(strPdfName As String)
         Dim CanImage As InkCanImage
-        Dim m_AcroApp As CAcroPDDoc = Nothing
+        Dim m_AcroDoc As CAcroPDDoc = Nothing
         Dim m_AcroPage As CAcroPDPage = Nothing
         Dim m_AcroPoint As CAcroPoint
         Dim m_AcroRect As CAcroRect = Nothing
 
         Try
             ' Open the file.
-            m_AcroApp = CreateObject("AcroExch.PDDoc")
+            m_AcroDoc = CreateObject("AcroExch.PDDoc")
             ' A failed Open becomes a FileNotFoundException, which is wrapped again at the
             ' Catch below.
-            If m_AcroApp.Open(strPdfName) = False Then
+            If m_AcroDoc.Open(strPdfName) = False Then
                 Throw New System.IO.FileNotFoundException()
             End If
 
             ' Read file attributes.
-            Dim numPages As Integer = m_AcroApp.GetNumPages()
+            Dim numPages As Integer = m_AcroDoc.GetNumPages()
 
             ' Get each page.
             For i As Integer = 0 To numPages - 1
-                m_AcroPage = m_AcroApp.AcquirePage(i)
+                m_AcroPage = m_AcroDoc.AcquirePage(i)
                 m_AcroPoint = m_AcroPage.GetSize()
 
                 ' A new rectangle is made for each page so that it covers that page's full
@@ -216,23 +215,23 @@ Partial Public Class WinMain
             Next i
 
             ' Close the document.
-            m_AcroApp.Close()
+            m_AcroDoc.Close()
 
             ' Release the document.
-            Marshal.ReleaseComObject(m_AcroApp)
-            m_AcroApp = Nothing
+            Marshal.ReleaseComObject(m_AcroDoc)
+            m_AcroDoc = Nothing
 
             ' After the COM objects are released, every process named Acrobat is ended.
             Dim allProc As Process() = Process.GetProcesses()
-            For Each painter As Process In allProc
-                If painter.ProcessName = "Acrobat" Then
-                    painter.Kill()
+            For Each p As Process In allProc
+                If p.ProcessName = "Acrobat" Then
+                    p.Kill()
                 End If
             Next
 
         Catch ex As Exception
             ' A failure on the way still closes and releases the document.
-            If m_AcroApp IsNot Nothing Then m_AcroApp.Close() : Marshal.ReleaseComObject(m_AcroApp)
+            If m_AcroDoc IsNot Nothing Then m_AcroDoc.Close() : Marshal.ReleaseComObject(m_AcroDoc)
             Throw New Exception(ex.ToString())
         End Try
 

@@ -210,14 +210,14 @@ Partial Public Class WinMain
                     ' Tags of 7 characters or fewer cannot hold a prefix plus a name and go
                     ' straight to DoMenuItem.
                     If miTag.Length < 8 Then GoTo L
-                    Dim tag1, tag2 As String
-                    ' Example: "UserSelabc" gives tag1 "UserSel" and tag2 "abc"; a name is at
+                    Dim tagPrefix, strUser As String
+                    ' Example: "UserSelabc" gives tagPrefix "UserSel" and strUser "abc"; a name is at
                     ' least one character.
-                    tag1 = miTag.Substring(0, 7)
-                    tag2 = miTag.Substring(7, miTag.Length - 7)
-                    Select Case tag1.ToLower
+                    tagPrefix = miTag.Substring(0, 7)
+                    strUser = miTag.Substring(7, miTag.Length - 7)
+                    Select Case tagPrefix.ToLower
                         Case "usersel"
-                            Dim ruU As UserInfo = LoadUserInfo(tag2, My.Application.Info.DirectoryPath & "\UserInfo.xml")
+                            Dim selUser As UserInfo = LoadUserInfo(strUser, My.Application.Info.DirectoryPath & "\UserInfo.xml")
 
                             ' Unchecks every entry in the user menu, including the default one,
                             ' before checking the selected user.
@@ -230,15 +230,15 @@ Partial Public Class WinMain
                             ' The clicked item is a child, so its parent is the user entry that
                             ' gets the check mark.
                             DirectCast(mi.Parent, MenuItem).IsChecked = True
-                            SetUserTB(ruU, 1)
+                            SetUserTB(selUser, 1)
                         Case "useredt"
-                            Dim ui As UserInfo = LoadUserInfo(tag2, My.Application.Info.DirectoryPath & "\UserInfo.xml")
+                            Dim ui As UserInfo = LoadUserInfo(strUser, My.Application.Info.DirectoryPath & "\UserInfo.xml")
 
                             Dim uNewUser As New NewUser
                             uNewUser.Title = RES("EditUser")
                             ' The name comes from the tag and is read-only, so the saved profile
                             ' keeps the name the menu tags are built from.
-                            uNewUser.TBUserName.Text = tag2
+                            uNewUser.TBUserName.Text = strUser
                             uNewUser.TBUserName.IsReadOnly = True
                             uNewUser.ChB1.IsChecked = ui.NewPage
                             uNewUser.ChB2.IsChecked = ui.PrevPage
@@ -294,7 +294,7 @@ Partial Public Class WinMain
                             End If
 
                         Case "userdel"
-                            DelUser(tag2, My.Application.Info.DirectoryPath & "\UserInfo.xml")
+                            DelUser(strUser, My.Application.Info.DirectoryPath & "\UserInfo.xml")
                             ' The user's menu entry is removed whatever DelUser does.
                             miUserManage.Items.Remove(DirectCast(mi.Parent, MenuItem))
                     End Select

@@ -11,7 +11,7 @@ Partial Public Class WinMain
     Inherits System.Windows.Window
 
 
-    Public Sub Mn_Click()
+    Public Sub AddTool()
 
         Dim ofd As New Forms.OpenFileDialog()
         ofd.FileName = ""
@@ -54,9 +54,9 @@ Partial Public Class WinMain
                         di.Create()
                     End If
 
-                    Dim ausflag = New FileStream(outdir + "\Icon\" & strName0 & ".ico", FileMode.Create, FileAccess.ReadWrite)
-                    myicon.Save(ausflag)
-                    ausflag.Close()
+                    Dim fsIcon = New FileStream(outdir + "\Icon\" & strName0 & ".ico", FileMode.Create, FileAccess.ReadWrite)
+                    myicon.Save(fsIcon)
+                    fsIcon.Close()
                 End If
                 If Not strAList.Contains(lpszFile2) Then strAList.Add(lpszFile2)
                 ' The list is saved before the toolbar check below, so the tool persists even when
@@ -146,13 +146,13 @@ Partial Public Class WinMain
         Dim aCntxMenu As New ContextMenu
 
 
-        Dim aReplace As New MenuItem
-        aReplace.Tag = tag
-        aReplace.Header = ModLang.Deletool
-        aReplace.AddHandler(MenuItem.ClickEvent, New RoutedEventHandler(AddressOf butMenu_Click))
+        Dim aDelete As New MenuItem
+        aDelete.Tag = tag
+        aDelete.Header = ModLang.Deletool
+        aDelete.AddHandler(MenuItem.ClickEvent, New RoutedEventHandler(AddressOf butMenu_Click))
 
 
-        aCntxMenu.Items.Add(aReplace)
+        aCntxMenu.Items.Add(aDelete)
 
         Return aCntxMenu
     End Function
