@@ -75,7 +75,7 @@ Partial Public Class WinMain
         Next
         initToolMenu()
         SetNotifyIco()
-        SetWordProc()
+        SetWndProc()
     End Sub
 
     ''' <summary>

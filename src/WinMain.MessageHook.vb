@@ -16,11 +16,11 @@ Partial Public Class WinMain
         ' Every path returns IntPtr.Zero, so whether a message is consumed depends only on
         ' handled.
         Try
-            If CuPage.CuMode = opMode.multipen And msg >= 1027 And msg <= 1044 Then
+            If CuPage.CuMode = opMode.multipen And msg >= MyWM_PEN_BASE And msg <= MYWM_PEN_TOP Then
                 '1027多笔 左笔在Down   1030 多笔 右笔在Down 1033 3笔在Down 1036 4笔在Down 1039 5笔在Down
                 '1028多笔 左笔在Move   1031 多笔 右笔在Move 1034 3笔在Move 1037 4笔在Move 1040 5笔在Move
                 '1029多笔 左笔在Up     1032 多笔 右笔在Up   1035 3笔在Up   1038 4笔在Up   1041 5笔在Up
-                Dim x As Short = msg - 1027 '0-17   0-1多笔 左笔在Down 右笔在Down,2-3 3笔在Down
+                Dim x As Short = msg - MyWM_PEN_BASE '0-17   0-1多笔 左笔在Down 右笔在Down,2-3 3笔在Down
                 ' Codes come in threes per pen x \ 3: down and move add a point, up lifts the pen.
                 ' For example, 1031 gives x = 4, which is pen 1 moving, and 1032 gives x = 5,
                 ' which lifts pen 1. Offsets 0 to 17 give pens 0 to 5, so mPenDownState and
@@ -65,8 +65,8 @@ Partial Public Class WinMain
                         mPenDownState(i) = False
                 End Select
             End If
-            If CuPage.CuMode = opMode.multipen And msg >= 1057 And msg <= 1076 Then
-                Dim x As Short = msg - 1057
+            If CuPage.CuMode = opMode.multipen And msg >= MyWM_ERASER_BASE And msg <= MYWM_ERASER_TOP Then
+                Dim x As Short = msg - MyWM_ERASER_BASE
                 ' Eraser codes come in pairs. Offsets 0 to 19 give erasers 0 to 9, so
                 ' mEraserDownState needs at least ten entries.
                 Dim i As Short = x \ 2
@@ -83,11 +83,11 @@ Partial Public Class WinMain
                             DragCanvas.SetCanBeDragged(CuPage.ActInkCan, False)
                             DragCanvas.SetCanBeDragged(CuPage.BackInkCan0, False)
                             '橡皮时大小
-                            Dim mm As Long = ((System.Windows.SystemParameters.PrimaryScreenWidth * 40 + 1023) \ 1024)
+                            Dim iEraserSize As Long = ((System.Windows.SystemParameters.PrimaryScreenWidth * 40 + 1023) \ 1024)
                             ' Only strokes in ActInkCan are hit-tested and removed.
                             Dim mSc As StrokeCollection = CuPage.ActInkCan.Strokes.HitTest(New StylusPoint(wParam.ToInt32 - CInt(Canvas.GetLeft(CuPage.myDrapCan0)),
                                                                                                             lParam.ToInt32 - CInt(Canvas.GetTop(CuPage.myDrapCan0))) _
-                                                                                                            , mm)
+                                                                                                            , iEraserSize)
                             ' HitTest returns its own collection, so removing from
                             ' ActInkCan.Strokes while looping over mSc does not disturb the loop.
                             ' With no hits, Count is 0 and the body is skipped.
@@ -111,7 +111,7 @@ Partial Public Class WinMain
                     handled = True
                 ' Message 22 is not marked handled, so it still goes on to the next hook or the
                 ' window procedure.
-                Case 22
+                Case MyWM_SpotLight
                     Visibility = Windows.Visibility.Visible
                     MyFrame1.Visibility = Windows.Visibility.Visible
                     Dim ptt As Point = New Point(wParam.ToInt32, lParam.ToInt32)
@@ -127,7 +127,7 @@ Partial Public Class WinMain
                 ' and focus alone. Any code not listed is still marked handled.
                 Case MyWM_But
                     Select Case wParam
-                        Case 1
+                        Case MyBut_Prev
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB(cbPrev.Tag.ToString.ToLower, cbPrev)
@@ -135,7 +135,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 2
+                        Case MyBut_Next
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB(cbNext.Tag.ToString.ToLower, cbNext)
@@ -143,7 +143,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 3 '指针
+                        Case MyBut_Select '指针
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbErase.Tag = "Arrow"
@@ -152,7 +152,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 10 '铅笔
+                        Case MyBut_Pen '铅笔
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB("Pencil", cbPencil)
@@ -160,7 +160,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 20
+                        Case MyBut_SmartPen
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB("zineng", cbzineng)
@@ -168,7 +168,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 11 '笔
+                        Case MyBut_SoftPen '笔
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbErase.Tag = "Pen"
@@ -177,7 +177,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 21
+                        Case MyBut_MultiPen
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB("multipen", cbMultiPen)
@@ -185,7 +185,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 23
+                        Case MyBut_Zoom
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB("scxzoom", cbZoom)
@@ -193,7 +193,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 24
+                        Case MyBut_Rotation
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             ' Codes 23 and 24 both select zoom.
@@ -202,7 +202,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 26
+                        Case MyBut_Selection
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB("selection", cbSelect)
@@ -210,7 +210,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 27
+                        Case MyBut_NonMode
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             ' This clears the tool mode and releases the highlighted button,
@@ -224,7 +224,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 12 '荧光笔
+                        Case MyBut_HighlightPen '荧光笔
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbErase.Tag = "Pen"
@@ -237,7 +237,7 @@ Partial Public Class WinMain
                             IsHighlighter = True
                             inkColor = mInkColor
                             Me.Activate()
-                        Case 4 '空白
+                        Case MyBut_NewWhite '空白
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             AddVisualToLB(NewPage(ModMain.BgMode.BgWhite))
@@ -246,7 +246,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 5 '空白
+                        Case MyBut_NewBlack '空白
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             AddVisualToLB(NewPage(ModMain.BgMode.BgBlack))
@@ -255,7 +255,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 6 '壁纸
+                        Case MyBut_NewWindows '壁纸
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             AddVisualToLB(NewPage(ModMain.BgMode.bgImageS))
@@ -264,16 +264,16 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 15
+                        Case MyBut_PageList
                             IsShowPageIdx = Not IsShowPageIdx
                             If IsShowPageIdx = True Then
                                 PageBar.Visibility = Windows.Visibility.Visible
                             Else
                                 PageBar.Visibility = Windows.Visibility.Collapsed
                             End If
-                        Case 16
+                        Case MyBut_KeyBoard
                             DoMenuItem("osk")
-                        Case 7 '笔 1
+                        Case MyBut_PenSmall '笔 1
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             ' Codes 7, 8 and 9 set the width to 2, 4 or 6 before selecting the
@@ -284,7 +284,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 8 '笔 2
+                        Case MyBut_PenMiddle '笔 2
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             InkW = 4
@@ -293,7 +293,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 9 '笔 3
+                        Case MyBut_PenBig '笔 3
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             InkW = 6
@@ -302,7 +302,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 14
+                        Case MyBut_Save
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             DoMenuItem("save")
@@ -310,7 +310,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 25 '遮罩
+                        Case MyBut_Mask '遮罩
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             DoMenuItem("mask")
@@ -318,7 +318,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 101 '蓝色
+                        Case MyBut_BluePen '蓝色
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             ' Codes 100 to 102 set the colour before selecting the pencil. The
@@ -329,7 +329,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 100 '红色
+                        Case MyBut_RedPen '红色
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             inkColor = Colors.Red
@@ -347,7 +347,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 17
+                        Case MyBut_Undo
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB(cbUndo.Tag.ToString.ToLower, cbUndo)
@@ -355,7 +355,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 18
+                        Case MyBut_Redo
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbMouseLeftButtonUpTB(cbRedo.Tag.ToString.ToLower, cbRedo)
@@ -363,7 +363,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 13
+                        Case MyBut_Eraser
                             Visibility = Windows.Visibility.Visible
                             MyFrame1.Visibility = Windows.Visibility.Visible
                             cbErase.Tag = "EraseStroke"
@@ -378,7 +378,7 @@ Partial Public Class WinMain
                                 Me.WindowState = System.Windows.WindowState.Normal
                             End If
                             Me.Activate()
-                        Case 19 '窗口
+                        Case MyBut_Windows '窗口
                             ' When the mixed toolbar window is showing, it is hidden and the main
                             ' window, toolbar and frame come back. If it is hidden or was never
                             ' created, the Windows button action runs instead.
@@ -398,9 +398,9 @@ Partial Public Class WinMain
                     handled = True
                 Case MyWM_XY
                     Select Case wParam
-                        Case 1
+                        Case MyXY_Begin
                             cbMouseLeftButtonUpTB(cbMove.Tag.ToString.ToLower, cbMove)
-                        Case 2
+                        Case MyXY_End
                             ' Code 2 returns to Pen only from Move mode; in any other mode it does
                             ' nothing. MyWM_XY codes are not marked handled.
                             If CuMode = opMode.Move Then
@@ -516,18 +516,18 @@ Partial Public Class WinMain
         Dim scrAllWidth As Integer = API.GetSystemMetrics(0) 'SM_CXSCREEN
         Dim scrAllHeight As Integer = API.GetSystemMetrics(1) 'SM_CYSCREEN
         '得到窗口尺寸，包括边框等
-        Dim cyBorder As Integer = API.GetSystemMetrics(32) '边缘宽度
-        Dim cxBorder As Integer = API.GetSystemMetrics(33) '边缘高度
+        Dim cxFrame As Integer = API.GetSystemMetrics(32) '边缘宽度
+        Dim cyFrame As Integer = API.GetSystemMetrics(33) '边缘高度
         '计算修正的窗口尺寸
-        Dim scrWindowLeft As Integer = -cyBorder
-        Dim scrWindowTop As Integer = -cxBorder
+        Dim scrWindowLeft As Integer = -cxFrame
+        Dim scrWindowTop As Integer = -cyFrame
         ' The size is the screen plus one frame on each side. A 1920 x 1080 screen with frames of
         ' 4 gives 1928 x 1088, placed at -4, -4 so the frames lie off screen.
-        Dim scrWindowWidth As Integer = scrAllWidth + 2 * cyBorder
-        Dim scrWindowHeight As Integer = scrAllHeight + 2 * cxBorder
+        Dim scrWindowWidth As Integer = scrAllWidth + 2 * cxFrame
+        Dim scrWindowHeight As Integer = scrAllHeight + 2 * cyFrame
         '定位窗口
-        Dim ret As Integer = New WindowInteropHelper(Me).Handle.ToInt32
-        API.SetWindowPos(ret, -1, scrWindowLeft, scrWindowTop, scrWindowWidth, scrWindowHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
+        Dim wndHandle As Integer = New WindowInteropHelper(Me).Handle.ToInt32
+        API.SetWindowPos(wndHandle, -1, scrWindowLeft, scrWindowTop, scrWindowWidth, scrWindowHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
     End Sub
     '显示左屏区域
     Private Sub ShowLeftScreen()
@@ -540,8 +540,8 @@ Partial Public Class WinMain
 
         ' Half width rounds up, so 1367 gives 684. The left half gets no frame padding.
         Dim scrHalfWidth As Integer = (scrAllWidth + 1) \ 2
-        Dim ret As Integer = New WindowInteropHelper(Me).Handle.ToInt32
-        API.SetWindowPos(ret, -1, 0, 0, scrHalfWidth, scrAllHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
+        Dim wndHandle As Integer = New WindowInteropHelper(Me).Handle.ToInt32
+        API.SetWindowPos(wndHandle, -1, 0, 0, scrHalfWidth, scrAllHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
     End Sub
     '显示右屏区域
     Private Sub ShowRightScreen()
@@ -552,16 +552,16 @@ Partial Public Class WinMain
         Dim scrAllWidth As Integer = API.GetSystemMetrics(0) 'SM_CXSCREEN
         Dim scrAllHeight As Integer = API.GetSystemMetrics(1) 'SM_CYSCREEN
         '得到窗口尺寸，包括边框等
-        Dim cyBorder As Integer = API.GetSystemMetrics(32) '边缘宽度
-        Dim cxBorder As Integer = API.GetSystemMetrics(33) '边缘高度
+        Dim cxFrame As Integer = API.GetSystemMetrics(32) '边缘宽度
+        Dim cyFrame As Integer = API.GetSystemMetrics(33) '边缘高度
         Dim scrHalfWidth As Integer = (scrAllWidth + 1) \ 2
         '计算修正的窗口尺寸
-        Dim scrWindowLeft As Integer = scrHalfWidth - cyBorder
-        Dim scrWindowTop As Integer = -cxBorder
-        Dim scrWindowWidth As Integer = scrHalfWidth + 2 * cyBorder
-        Dim scrWindowHeight As Integer = scrAllHeight + 2 * cxBorder
+        Dim scrWindowLeft As Integer = scrHalfWidth - cxFrame
+        Dim scrWindowTop As Integer = -cyFrame
+        Dim scrWindowWidth As Integer = scrHalfWidth + 2 * cxFrame
+        Dim scrWindowHeight As Integer = scrAllHeight + 2 * cyFrame
         '定位窗口
-        Dim ret As Integer = New WindowInteropHelper(Me).Handle.ToInt32
-        API.SetWindowPos(ret, -1, scrWindowLeft, scrWindowTop, scrWindowWidth, scrWindowHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
+        Dim wndHandle As Integer = New WindowInteropHelper(Me).Handle.ToInt32
+        API.SetWindowPos(wndHandle, -1, scrWindowLeft, scrWindowTop, scrWindowWidth, scrWindowHeight, 64) 'HWND_TOPMOST, SWP_SHOWWINDOW
     End Sub
 End Class

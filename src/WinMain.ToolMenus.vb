@@ -515,13 +515,13 @@ Partial Public Class WinMain
             oXmlDocument.XmlResolver = Nothing
             If My.Computer.FileSystem.FileExists(XmlPath) Then
                 oXmlDocument.Load(XmlPath)
-                Dim oRoleNodes As XmlNodeList
+                Dim oUserNodes As XmlNodeList
                 ' The root element must be named User. If it is missing, this returns Nothing and
                 ' the exception is swallowed below.
-                oRoleNodes = oXmlDocument.SelectSingleNode("User").ChildNodes
+                oUserNodes = oXmlDocument.SelectSingleNode("User").ChildNodes
                 Dim oNode As XmlNode
                 Dim oElement As XmlElement
-                For Each oNode In oRoleNodes
+                For Each oNode In oUserNodes
                     ' Every child of User must be an element. A comment or text node fails this
                     ' cast and stops loading, keeping only the names read so far.
                     oElement = oNode

@@ -40,34 +40,34 @@ Partial Public Class WinMain
             ' comment or text node under User throws here.
             xe = oXn
             If xe.GetAttribute("UserName") = UserName Then
-                Dim cn As New UserInfo(xe.GetAttribute("UserName"))
+                Dim oUserInfo As New UserInfo(xe.GetAttribute("UserName"))
                 ' Settings are read by position, not by element name: index 0 is NewPage through
                 ' 21 MultiPen, the order AddUser appends them. Reordering either side swaps
                 ' settings without an error, and a Node with fewer than 22 children makes Item
                 ' return Nothing so the read throws.
-                cn.NewPage = xe.ChildNodes.Item(0).InnerText
-                cn.PrevPage = xe.ChildNodes.Item(1).InnerText
-                cn.NextPage = xe.ChildNodes.Item(2).InnerText
-                cn.Pen = xe.ChildNodes.Item(3).InnerText
-                cn.SoftPen = xe.ChildNodes.Item(4).InnerText
-                cn.SmartPen = xe.ChildNodes.Item(5).InnerText
-                cn.Shape = xe.ChildNodes.Item(6).InnerText
-                cn.Video = xe.ChildNodes.Item(7).InnerText
-                cn.Text = xe.ChildNodes.Item(8).InnerText
-                cn.Fill = xe.ChildNodes.Item(9).InnerText
-                cn.SelStroke = xe.ChildNodes.Item(10).InnerText
-                cn.SelObj = xe.ChildNodes.Item(11).InnerText
-                cn.Rotate = xe.ChildNodes.Item(12).InnerText
-                cn.PenColor = xe.ChildNodes.Item(13).InnerText
-                cn.FillColor = xe.ChildNodes.Item(14).InnerText
-                cn.PenWidth = xe.ChildNodes.Item(15).InnerText
-                cn.Earse = xe.ChildNodes.Item(16).InnerText
-                cn.Undo = xe.ChildNodes.Item(17).InnerText
-                cn.Redo = xe.ChildNodes.Item(18).InnerText
-                cn.Move = xe.ChildNodes.Item(19).InnerText
-                cn.GoBack = xe.ChildNodes.Item(20).InnerText
-                cn.MultiPen = xe.ChildNodes.Item(21).InnerText
-                Return cn
+                oUserInfo.NewPage = xe.ChildNodes.Item(0).InnerText
+                oUserInfo.PrevPage = xe.ChildNodes.Item(1).InnerText
+                oUserInfo.NextPage = xe.ChildNodes.Item(2).InnerText
+                oUserInfo.Pen = xe.ChildNodes.Item(3).InnerText
+                oUserInfo.SoftPen = xe.ChildNodes.Item(4).InnerText
+                oUserInfo.SmartPen = xe.ChildNodes.Item(5).InnerText
+                oUserInfo.Shape = xe.ChildNodes.Item(6).InnerText
+                oUserInfo.Video = xe.ChildNodes.Item(7).InnerText
+                oUserInfo.Text = xe.ChildNodes.Item(8).InnerText
+                oUserInfo.Fill = xe.ChildNodes.Item(9).InnerText
+                oUserInfo.SelStroke = xe.ChildNodes.Item(10).InnerText
+                oUserInfo.SelObj = xe.ChildNodes.Item(11).InnerText
+                oUserInfo.Rotate = xe.ChildNodes.Item(12).InnerText
+                oUserInfo.PenColor = xe.ChildNodes.Item(13).InnerText
+                oUserInfo.FillColor = xe.ChildNodes.Item(14).InnerText
+                oUserInfo.PenWidth = xe.ChildNodes.Item(15).InnerText
+                oUserInfo.Earse = xe.ChildNodes.Item(16).InnerText
+                oUserInfo.Undo = xe.ChildNodes.Item(17).InnerText
+                oUserInfo.Redo = xe.ChildNodes.Item(18).InnerText
+                oUserInfo.Move = xe.ChildNodes.Item(19).InnerText
+                oUserInfo.GoBack = xe.ChildNodes.Item(20).InnerText
+                oUserInfo.MultiPen = xe.ChildNodes.Item(21).InnerText
+                Return oUserInfo
             End If
         Next
         ' Nothing means no Node carries this UserName, so callers must check before using the

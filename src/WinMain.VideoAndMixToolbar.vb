@@ -298,7 +298,7 @@ Partial Public Class WinMain
             ang2 = Math.Atan2(p.Y - CP.Y, p.X - CP.X) * degressPerRadian
             dang = ang2 - ang1
             oCtrlCanVideo.AngRot = dang
-            Dim r1, r2, OrgRatio, H1 As Double
+            Dim r1, r2, OrgRatio As Double
             r1 = Math.Sqrt((op.Y - CP.Y) ^ 2 + (op.X - CP.X) ^ 2)
             r2 = Math.Sqrt((p.Y - CP.Y) ^ 2 + (p.X - CP.X) ^ 2)
 
@@ -306,10 +306,8 @@ Partial Public Class WinMain
             ' Infinity or NaN rather than throwing.
             OrgRatio = r2 / r1
             ' The same ratio feeds both axes, so the player keeps its aspect ratio while scaling.
-            H1 = OrgRatio
-
             oCtrlCanVideo.ScXadd = OrgRatio
-            oCtrlCanVideo.ScYadd = H1
+            oCtrlCanVideo.ScYadd = OrgRatio
             op = p
         End If
     End Sub
@@ -348,11 +346,11 @@ Partial Public Class WinMain
                     oPg.BackInkCan0.DefaultDrawingAttributes.FitToCurve = True
                     oPg.BackInkCan0.DefaultDrawingAttributes.IgnorePressure = True
                     For Each oIm As Object In oPg.myDrapCan0.Children
-                        Dim Name As String
-                        Name = oIm.GetType.Name.ToString
+                        Dim sTypeName As String
+                        sTypeName = oIm.GetType.Name
                         ' Children are matched by exact type name and reached late-bound, so any
                         ' other type name is skipped.
-                        If Name = "InkCanImage" OrElse Name = "InkCanVideo" Then
+                        If sTypeName = "InkCanImage" OrElse sTypeName = "InkCanVideo" Then
                             oIm.DefaultDrawingAttributes.FitToCurve = True
                             oIm.DefaultDrawingAttributes.IgnorePressure = True
                         End If
@@ -371,9 +369,9 @@ Partial Public Class WinMain
                     oPg.BackInkCan0.DefaultDrawingAttributes.FitToCurve = False
                     oPg.BackInkCan0.DefaultDrawingAttributes.IgnorePressure = False
                     For Each oIm As Object In oPg.myDrapCan0.Children
-                        Dim Name As String
-                        Name = oIm.GetType.Name.ToString
-                        If Name = "InkCanImage" OrElse Name = "InkCanVideo" Then
+                        Dim sTypeName As String
+                        sTypeName = oIm.GetType.Name
+                        If sTypeName = "InkCanImage" OrElse sTypeName = "InkCanVideo" Then
                             oIm.DefaultDrawingAttributes.FitToCurve = False
                             oIm.DefaultDrawingAttributes.IgnorePressure = False
                         End If
@@ -615,7 +613,7 @@ Partial Public Class WinMain
     ''' The handle is zero until the window has a native handle; in that case no message hook is
     ''' added.
     ''' </summary>
-    Private Sub SetWordProc()
+    Private Sub SetWndProc()
         Dim interopHelper As System.Windows.Interop.WindowInteropHelper = New System.Windows.Interop.WindowInteropHelper(Me)
         Dim hwnd As IntPtr = interopHelper.Handle
 

@@ -166,9 +166,9 @@ Partial Public Class WinMain
 #Region "Pen Define"
 
     ''' <summary>
-    ''' Pen messages come in Down/Up pairs starting at 1027 (&amp;H3EB + &amp;H18). For a message m
-    ''' in MyWM_PEN_BASE..MYWM_PEN_TOP, (m - base) \ 2 gives the pen number 0 to 8, and an even (m -
-    ''' base) means Down. For example, MyWM_PENC_Down = 1031 gives 4 \ 2 = pen 2, Down.
+    ''' Pen messages start at 1027 (&amp;H3EB + &amp;H18). MessageHookHandler reads a message m in
+    ''' MyWM_PEN_BASE..MYWM_PEN_TOP in threes: (m - base) \ 3 gives the pen number 0 to 5, and
+    ''' (m - base) Mod 3 gives Down, Move or Up. For example, 1031 gives 4: pen 1, Move.
     ''' </summary>
     Const MyWM_PEN_BASE As Int32 = &H3EB + &H18
     Const MyWM_PENA_Down As Int32 = &H3EB + &H18
@@ -282,8 +282,8 @@ Partial Public Class WinMain
     Public Const MyBut_SmartPen As Short = 20
     Public Const MyBut_MultiPen As Short = 21
     ''' <summary>
-    ''' Although its name uses the MyWM prefix, this is a button code in the same 1..27 series, not
-    ''' a window message number.
+    ''' Its value lies in the 1..27 button series, but MessageHookHandler takes it as a message
+    ''' number: message 22 moves the spotlight to the point in wParam and lParam and switches it on.
     ''' </summary>
     Public Const MyWM_SpotLight As Short = 22
     Public Const MyBut_Zoom As Short = 23
