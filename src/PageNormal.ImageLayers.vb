@@ -30,13 +30,13 @@ Partial Public Class PageNormal
         ' takes.
         If visual.GetType.IsAssignableFrom(GetType(Ellipse)) Then
             ' Add the visual hit to our list of hit results.
-            R = CType(visual, Shape)
+            mHitShape = CType(visual, Shape)
 
-            ' R keeps the last Ellipse hit, even after it has been removed from ActInkCan.
+            ' mHitShape keeps the last Ellipse hit, even after it has been removed from ActInkCan.
             If CuMode = opMode.EraseStroke Then
-                ActInkCan.Children.Remove(R)
+                ActInkCan.Children.Remove(mHitShape)
             ElseIf CuMode = opMode.Fill Then
-                R.Fill = New SolidColorBrush(mInkColorF)
+                mHitShape.Fill = New SolidColorBrush(mInkColorF)
             End If
             Return CType(8, HitTestResultBehavior)
         ElseIf visual.GetType.IsAssignableFrom(GetType(Line)) Then
@@ -569,9 +569,9 @@ Partial Public Class PageNormal
 
     '添加新视频
     Public Function AddInkVideoPlayer(ByVal FName As String) As PlayerElment
-        Dim MyInkCan As PlayerElment = New PlayerElment(FName)
+        Dim MyPlayer As PlayerElment = New PlayerElment(FName)
 
-        MyInkCan.Name = "InkCanVideo_" & CuPageIndex.ToString & "_" & myDrapCan0.Children.Count.ToString
+        MyPlayer.Name = "InkCanVideo_" & CuPageIndex.ToString & "_" & myDrapCan0.Children.Count.ToString
 
         ' Assumes an 800 x 500 player and clamps at the page edge. A 1024 width gives 112, a 640
         ' width gives -80, clamped to 0.
@@ -580,30 +580,30 @@ Partial Public Class PageNormal
         If tmpLeft < 0 Then tmpLeft = 0
         If tmpTop < 0 Then tmpTop = 0
 
-        MyInkCan.RenderTransform = New MatrixTransform()
-        myDrapCan0.Children.Add(MyInkCan)
+        MyPlayer.RenderTransform = New MatrixTransform()
+        myDrapCan0.Children.Add(MyPlayer)
 
-        DragCanvas.SetCanBeDragged(MyInkCan, True)
-        Canvas.SetLeft(MyInkCan, tmpLeft)
-        Canvas.SetTop(MyInkCan, tmpTop)
+        DragCanvas.SetCanBeDragged(MyPlayer, True)
+        Canvas.SetLeft(MyPlayer, tmpLeft)
+        Canvas.SetTop(MyPlayer, tmpTop)
 
-        MyInkCan.inkColor = mInkColor
-        MyInkCan.inkW = mInkW
+        MyPlayer.inkColor = mInkColor
+        MyPlayer.inkW = mInkW
 
 
-        AddHandler MyInkCan.PreviewMouseLeftButtonDown, AddressOf VPlayer_PreviewMouseLeftButtonDown
-        AddHandler MyInkCan.ResizeGrip1.MouseEnter, AddressOf VPlayer_MouseEnter
-        AddHandler MyInkCan.ResizeGrip1.MouseLeave, AddressOf VPlayer_MouseLeave
-        AddHandler MyInkCan.bt_Max.MouseEnter, AddressOf VPlayer_MouseEnter
-        AddHandler MyInkCan.bt_Max.MouseLeave, AddressOf VPlayer_MouseLeave
+        AddHandler MyPlayer.PreviewMouseLeftButtonDown, AddressOf VPlayer_PreviewMouseLeftButtonDown
+        AddHandler MyPlayer.ResizeGrip1.MouseEnter, AddressOf VPlayer_MouseEnter
+        AddHandler MyPlayer.ResizeGrip1.MouseLeave, AddressOf VPlayer_MouseLeave
+        AddHandler MyPlayer.bt_Max.MouseEnter, AddressOf VPlayer_MouseEnter
+        AddHandler MyPlayer.bt_Max.MouseLeave, AddressOf VPlayer_MouseLeave
 
         ' A ZIndex of 3000 keeps the player above siblings with lower ZIndex values in myDrapCan0.
-        Panel.SetZIndex(MyInkCan, 3000)
-        BringToFront(MyInkCan, 4)
+        Panel.SetZIndex(MyPlayer, 3000)
+        BringToFront(MyPlayer, 4)
         ' The player does not become ActInkCan, so saving and hit tests still target the previous
         ' layer.
         SetControlCursor()
-        Return MyInkCan
+        Return MyPlayer
     End Function
 
 

@@ -12,35 +12,35 @@ Partial Public Class PageNormal
 
     Public Function AddInkFlash(ByVal FName As String) As CtrlFlash
 
-        Dim ActFlash = New CtrlFlash
+        Dim NewIF = New CtrlFlash
         ' The name ends with the child count read before the Add, so it is unique only while no
         ' child has been removed.
-        ActFlash.Name = "InkCanVideoF_" & CuPageIndex.ToString & "_" & myDrapCan0.Children.Count.ToString
+        NewIF.Name = "InkCanVideoF_" & CuPageIndex.ToString & "_" & myDrapCan0.Children.Count.ToString
         Dim DLeft As Double, DTop As Double
-        ActFlash.Fname = FName
+        NewIF.Fname = FName
         ' The panel is centred as if it were 800x500, and the offsets are clamped to 0 on small
         ' screens. For example, a 1024x768 screen gives a left of 112 and a top of 134.
         DLeft = (ScrW - 800) / 2
         DTop = (ScrH - 500) / 2
         If DLeft < 0 Then DLeft = 0
         If DTop < 0 Then DTop = 0
-        myDrapCan0.Children.Add(ActFlash)
-        DragCanvas.SetCanBeDragged(ActFlash, True)
+        myDrapCan0.Children.Add(NewIF)
+        DragCanvas.SetCanBeDragged(NewIF, True)
 
-        Canvas.SetLeft(ActFlash, DLeft)
-        Canvas.SetTop(ActFlash, DTop)
-        AddHandler ActFlash.PreviewMouseLeftButtonDown, AddressOf VFlash_PreviewMouseLeftButtonDown
-        AddHandler ActFlash.ResizeGrip1.MouseEnter, AddressOf VFlash_MouseEnter
-        AddHandler ActFlash.ResizeGrip1.MouseLeave, AddressOf VFlash_MouseLeave
-        AddHandler ActFlash.bt_Max.MouseEnter, AddressOf VFlash_MouseEnter
-        AddHandler ActFlash.bt_Max.MouseLeave, AddressOf VFlash_MouseLeave
+        Canvas.SetLeft(NewIF, DLeft)
+        Canvas.SetTop(NewIF, DTop)
+        AddHandler NewIF.PreviewMouseLeftButtonDown, AddressOf VFlash_PreviewMouseLeftButtonDown
+        AddHandler NewIF.ResizeGrip1.MouseEnter, AddressOf VFlash_MouseEnter
+        AddHandler NewIF.ResizeGrip1.MouseLeave, AddressOf VFlash_MouseLeave
+        AddHandler NewIF.bt_Max.MouseEnter, AddressOf VFlash_MouseEnter
+        AddHandler NewIF.bt_Max.MouseLeave, AddressOf VFlash_MouseLeave
         ' This sets the player band's base directly, so the panel lands in that band even when
         ' BringToFront finds no sibling with the same type name.
-        Panel.SetZIndex(ActFlash, 3000)
+        Panel.SetZIndex(NewIF, 3000)
 
-        BringToFront(ActFlash, 4)
+        BringToFront(NewIF, 4)
         SetControlCursor()
-        Return ActFlash
+        Return NewIF
     End Function
     Private Sub VPlayer_MouseEnter(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs)
         ' While the pointer is over the resize grip or the maximise button, dragging is turned off
@@ -159,17 +159,13 @@ Partial Public Class PageNormal
         ' If creation fails, a message is shown and the function returns Nothing, so callers must
         ' check the result.
         Try
-            Dim NewIVP = New InkCanVideo(FName, myDrapCan0)
-            Dim NewIV = NewIVP
+            Dim NewIV = New InkCanVideo(FName, myDrapCan0)
 
-            Dim mDLeft As Double, mDTop As Double
             NewIV.Name = "InkCanVideo_" & CuPageIndex.ToString & "_" & myDrapCan0.Children.Count.ToString
-            mDLeft = DLeft
-            mDTop = DTop
             myDrapCan0.Children.Add(NewIV)
 
-            Canvas.SetLeft(NewIV, mDLeft)
-            Canvas.SetTop(NewIV, mDTop)
+            Canvas.SetLeft(NewIV, DLeft)
+            Canvas.SetTop(NewIV, DTop)
             DragCanvas.SetCanBeDragged(NewIV, True)
             NewIV.DefaultDrawingAttributes.Color = mInkColor
             NewIV.DefaultDrawingAttributes.IsHighlighter = MWin.IsHighlighter
@@ -196,20 +192,16 @@ Partial Public Class PageNormal
     Public Function AddInkVideoPlayer(ByVal FName As String, ByVal DLeft As Integer, ByVal DTop As Integer, ByVal DWidth As Integer, ByVal DHeight As Integer) As PlayerElment
 
         Try
-            Dim NewIVP = New PlayerElment(FName)
+            Dim NewIV = New PlayerElment(FName)
 
-            Dim NewIV = NewIVP
-            Dim mDLeft As Double, mDTop As Double
             NewIV.Name = "InkCanVideo_" & CuPageIndex.ToString & "_" & myDrapCan0.Children.Count.ToString
 
-            mDLeft = DLeft
-            mDTop = DTop
             myDrapCan0.Children.Add(NewIV)
             DragCanvas.SetCanBeDragged(NewIV, True)
             NewIV.Width = CDbl(DWidth)
             NewIV.Height = CDbl(DHeight)
-            Canvas.SetLeft(NewIV, mDLeft)
-            Canvas.SetTop(NewIV, mDTop)
+            Canvas.SetLeft(NewIV, DLeft)
+            Canvas.SetTop(NewIV, DTop)
             NewIV.inkColor = mInkColor
             NewIV.inkW = mInkW
             AddHandler NewIV.PreviewMouseLeftButtonDown, AddressOf VPlayer_PreviewMouseLeftButtonDown
@@ -231,15 +223,12 @@ Partial Public Class PageNormal
             NewIF.Fname = FName
 
             NewIF.Name = "InkCanVideo_" & CuPageIndex.ToString & "_" & myDrapCan0.Children.Count.ToString
-            Dim mDLeft As Double, mDTop As Double
-            mDLeft = DLeft
-            mDTop = DTop
             myDrapCan0.Children.Add(NewIF)
             DragCanvas.SetCanBeDragged(NewIF, True)
             NewIF.Width = CDbl(DWidth)
             NewIF.Height = CDbl(DHeight)
-            Canvas.SetLeft(NewIF, mDLeft)
-            Canvas.SetTop(NewIF, mDTop)
+            Canvas.SetLeft(NewIF, DLeft)
+            Canvas.SetTop(NewIF, DTop)
             AddHandler NewIF.PreviewMouseLeftButtonDown, AddressOf VFlash_PreviewMouseLeftButtonDown
             AddHandler NewIF.ResizeGrip1.MouseEnter, AddressOf VFlash_MouseEnter
             AddHandler NewIF.ResizeGrip1.MouseLeave, AddressOf VFlash_MouseLeave
@@ -278,20 +267,20 @@ Partial Public Class PageNormal
         Try
             Dim ctb As CtrlTextBox
             ctb = CType(sender, CtrlTextBox)
-            Dim op As Point = e.GetPosition(ctb)
+            Dim pt As Point = e.GetPosition(ctb)
             If e.LeftButton = Input.MouseButtonState.Pressed Then
                 ' The point (0,0) counts as "no previous point". Moves of less than 4 pixels on
                 ' both axes are ignored, which keeps drag toggling from flickering.
                 If op_pre <> New Point(0, 0) Then
-                    Dim tempL As Integer = Math.Max(Math.Abs(op.X - op_pre.X), Math.Abs(op.Y - op_pre.Y))
+                    Dim tempL As Integer = Math.Max(Math.Abs(pt.X - op_pre.X), Math.Abs(pt.Y - op_pre.Y))
                     If tempL < 4 Then Exit Sub
                 End If
-                op_pre = op
+                op_pre = pt
             End If
 
             ' The bottom-right 17x17 corner is the text box's resize area, so dragging is disabled
             ' there.
-            If op.X > (ctb.Width - 17) And op.Y > (ctb.Height - 17) Then
+            If pt.X > (ctb.Width - 17) And pt.Y > (ctb.Height - 17) Then
                 DragCanvas.SetCanBeDragged(ctb, False)
             Else
                 DragCanvas.SetCanBeDragged(ctb, True)
@@ -489,7 +478,6 @@ Partial Public Class PageNormal
 
     Private Sub BackInkCan0_StrokeCollected(ByVal sender As System.Object, ByVal e As System.Windows.Controls.InkCanvasStrokeCollectedEventArgs)
         bolEdited = True
-        Dim ia As InkAnalyzer = m_analyzer
         ' Handwriting is analysed only in zineng mode and only for strokes on the background
         ' canvas. Strokes on ink video panels are never sent to the analyser.
         If mCuMode = opMode.zineng AndAlso (ActInkCan Is Me.BackInkCan0) Then

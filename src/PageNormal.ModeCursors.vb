@@ -47,7 +47,6 @@ Partial Public Class PageNormal
 
         Dim sBrush As SolidColorBrush
         Dim cc As Color
-        Dim tempMode As opMode
         ' Sets cursor, editing mode, drag permission and control mode on each child for the
         ' current tool. A mode without a case here, and multipen, leave every item as the previous
         ' tool set it.

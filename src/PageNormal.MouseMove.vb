@@ -103,7 +103,6 @@ Partial Public Class PageNormal
                 If bolDrawing = True Then
                     p = System.Windows.Input.Mouse.GetPosition(myDrapCan0)
                     If p = op Then Exit Sub
-                    Dim myoffsetY As Double = p.Y - op.Y
                 End If
             Case opMode.Move
                 '* 移動模式：滑鼠移動**************************************************************
@@ -154,20 +153,20 @@ Partial Public Class PageNormal
                                     Case Else
 
                                         For i As Short = 0 To CType(obCh, BaseSp).pts.Count - 1
-                                            Dim xny As New Point(CType(obCh, BaseSp).pts.Item(i).x + p.X - op.X + CurCanLeft, CType(obCh, BaseSp).pts.Item(i).y)
-                                            CType(obCh, BaseSp).pts.Item(i) = xny
+                                            Dim ptMoved As New Point(CType(obCh, BaseSp).pts.Item(i).x + p.X - op.X + CurCanLeft, CType(obCh, BaseSp).pts.Item(i).y)
+                                            CType(obCh, BaseSp).pts.Item(i) = ptMoved
                                         Next
                                         CType(obCh, BaseSp).InvalidateVisual()
                                 End Select
                             Next
                             '2014.12.25影片座標改變
                             Dim obch1 As Object
-                            Dim s8 As String
+                            Dim sTypeName As String
                             ' Children of myDrapCan0 other than InkCanvas keep their place on the
                             ' page by moving by the same excess.
                             For Each obch1 In myDrapCan0.Children
-                                s8 = obch1.GetType.Name
-                                Select Case s8
+                                sTypeName = obch1.GetType.Name
+                                Select Case sTypeName
                                     Case "InkCanvas"
                                     Case "InkCanImage"
                                         Canvas.SetLeft(obch1, Canvas.GetLeft(obch1) + p.X - op.X + CurCanLeft)
@@ -192,13 +191,13 @@ Partial Public Class PageNormal
                         End If
                     Else
                         '拉往右方
-                        Dim xxx As Double = myDrapCan0.Width - System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width + Canvas.GetLeft(myDrapCan0)
-                        ' xxx is how far the canvas's right edge reaches past the primary screen.
+                        Dim hiddenRight As Double = myDrapCan0.Width - System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width + Canvas.GetLeft(myDrapCan0)
+                        ' hiddenRight is how far the canvas's right edge reaches past the primary screen.
                         ' Example: width 2000, screen 1920, left -50 gives 30 pixels hidden on the
                         ' right. A leftward drag of 50 exceeds that by 20, so the width grows by
                         ' 20 before the canvas slides.
-                        If op.X - p.X - xxx > 0 Then
-                            myDrapCan0.Width = myDrapCan0.Width + op.X - p.X - xxx
+                        If op.X - p.X - hiddenRight > 0 Then
+                            myDrapCan0.Width = myDrapCan0.Width + op.X - p.X - hiddenRight
                             BackInkCan0.Width = myDrapCan0.Width
                             Canvas.SetLeft(myDrapCan0, Canvas.GetLeft(myDrapCan0) - (op.X - p.X))
                             Canvas.SetLeft(BackInkCan0, 0)
@@ -245,18 +244,18 @@ Partial Public Class PageNormal
                                     Case Else
 
                                         For i As Short = 0 To CType(obCh, BaseSp).pts.Count - 1
-                                            Dim xny As New Point(CType(obCh, BaseSp).pts.Item(i).x, CType(obCh, BaseSp).pts.Item(i).y + p.Y - op.Y + CurCanTop)
-                                            CType(obCh, BaseSp).pts.Item(i) = xny
+                                            Dim ptMoved As New Point(CType(obCh, BaseSp).pts.Item(i).x, CType(obCh, BaseSp).pts.Item(i).y + p.Y - op.Y + CurCanTop)
+                                            CType(obCh, BaseSp).pts.Item(i) = ptMoved
                                         Next
                                         CType(obCh, BaseSp).InvalidateVisual()
                                 End Select
                             Next
                             '2014.12.25影片座標改變
                             Dim obch1 As Object
-                            Dim s8 As String
+                            Dim sTypeName As String
                             For Each obch1 In myDrapCan0.Children
-                                s8 = obch1.GetType.Name
-                                Select Case s8
+                                sTypeName = obch1.GetType.Name
+                                Select Case sTypeName
                                     Case "InkCanvas"
                                     Case "InkCanImage"
                                         Canvas.SetTop(obch1, Canvas.GetTop(obch1) + p.Y - op.Y + CurCanTop)
@@ -276,11 +275,11 @@ Partial Public Class PageNormal
                         End If
                     Else
                         '拉往下方
-                        Dim xxx As Double = myDrapCan0.Height - System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height + Canvas.GetTop(myDrapCan0)
-                        ' xxx is how far the bottom edge reaches past the primary screen; a drag
+                        Dim hiddenBottom As Double = myDrapCan0.Height - System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height + Canvas.GetTop(myDrapCan0)
+                        ' hiddenBottom is how far the bottom edge reaches past the primary screen; a drag
                         ' up beyond it enlarges the height by the difference.
-                        If op.Y - p.Y - xxx > 0 Then
-                            myDrapCan0.Height = myDrapCan0.Height + op.Y - p.Y - xxx
+                        If op.Y - p.Y - hiddenBottom > 0 Then
+                            myDrapCan0.Height = myDrapCan0.Height + op.Y - p.Y - hiddenBottom
                             BackInkCan0.Height = myDrapCan0.Height
                             Canvas.SetTop(myDrapCan0, Canvas.GetTop(myDrapCan0) - (op.Y - p.Y))
                             Canvas.SetTop(BackInkCan0, 0)
@@ -524,16 +523,16 @@ Partial Public Class PageNormal
     Public Function FilterCallback(ByVal target As DependencyObject) As HitTestFilterBehavior
         ' Only ellipses are acted on, and the walk stops at the first one hit.
         If target.GetType.IsAssignableFrom(GetType(Shapes.Ellipse)) Then
-            R = target
+            mHitShape = target
             ' Erase mode removes the ellipse from the active canvas; Fill mode paints it with
             ' mInkColorF.
             If CuMode() = opMode.EraseStroke Then
 
-                ActInkCan.Children.Remove(R)
+                ActInkCan.Children.Remove(mHitShape)
 
             ElseIf CuMode() = opMode.Fill Then
 
-                R.Fill = New SolidColorBrush(mInkColorF)
+                mHitShape.Fill = New SolidColorBrush(mInkColorF)
 
             Else
 

@@ -70,7 +70,7 @@ Partial Public Class PageNormal
     End Sub
 
     Public Sub ClearPage()
-        Select Case CShort(isWhat(ActInkCan))
+        Select Case GetInkCanKind(ActInkCan)
             Case 1
                 ActInkCan.Children.RemoveRange(0, ActInkCan.Children.Count)
                 ActInkCan.Strokes.Clear()
@@ -190,62 +190,62 @@ Partial Public Class PageNormal
         '调用图形尺子工具
         Select Case ToolStyle
             Case "tri45"  '直角三角尺
-                Dim rdo As New CtrlTriangle45
-                myDrapCan0.Children.Add(rdo)
-                rdo.RenderTransformOrigin = New Point(0.0, 0.0)
+                Dim oTool As New CtrlTriangle45
+                myDrapCan0.Children.Add(oTool)
+                oTool.RenderTransformOrigin = New Point(0.0, 0.0)
                 ' The tool is placed at minus the canvas offset, which is the top-left of the
                 ' visible area after panning.
-                Canvas.SetLeft(rdo, -Canvas.GetLeft(myDrapCan0))
-                Canvas.SetTop(rdo, -Canvas.GetTop(myDrapCan0))
+                Canvas.SetLeft(oTool, -Canvas.GetLeft(myDrapCan0))
+                Canvas.SetTop(oTool, -Canvas.GetTop(myDrapCan0))
                 ' Each new tool becomes CurTool, so rotation acts on the most recently added tool.
                 ' An unknown style adds nothing and leaves CurTool unchanged.
-                CurTool = rdo
-                AddHandler rdo.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
-                AddHandler rdo.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
-                AddHandler rdo.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
+                CurTool = oTool
+                AddHandler oTool.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
+                AddHandler oTool.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
+                AddHandler oTool.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
 
             Case "tri30"
-                Dim rdo As New CtrlTriangle30
-                myDrapCan0.Children.Add(rdo)
-                rdo.RenderTransformOrigin = New Point(0.0, 0.0)
-                Canvas.SetLeft(rdo, -Canvas.GetLeft(myDrapCan0))
-                Canvas.SetTop(rdo, -Canvas.GetTop(myDrapCan0))
-                CurTool = rdo
-                AddHandler rdo.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
-                AddHandler rdo.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
-                AddHandler rdo.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
+                Dim oTool As New CtrlTriangle30
+                myDrapCan0.Children.Add(oTool)
+                oTool.RenderTransformOrigin = New Point(0.0, 0.0)
+                Canvas.SetLeft(oTool, -Canvas.GetLeft(myDrapCan0))
+                Canvas.SetTop(oTool, -Canvas.GetTop(myDrapCan0))
+                CurTool = oTool
+                AddHandler oTool.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
+                AddHandler oTool.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
+                AddHandler oTool.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
             Case "angle"
-                Dim rdo As New CtrlAngle
-                myDrapCan0.Children.Add(rdo)
-                rdo.RenderTransformOrigin = New Point(0.0, 0.0)
-                Canvas.SetLeft(rdo, -Canvas.GetLeft(myDrapCan0))
-                Canvas.SetTop(rdo, -Canvas.GetTop(myDrapCan0))
-                CurTool = rdo
-                AddHandler rdo.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
-                AddHandler rdo.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
-                AddHandler rdo.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
+                Dim oTool As New CtrlAngle
+                myDrapCan0.Children.Add(oTool)
+                oTool.RenderTransformOrigin = New Point(0.0, 0.0)
+                Canvas.SetLeft(oTool, -Canvas.GetLeft(myDrapCan0))
+                Canvas.SetTop(oTool, -Canvas.GetTop(myDrapCan0))
+                CurTool = oTool
+                AddHandler oTool.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
+                AddHandler oTool.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
+                AddHandler oTool.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
             Case "ruler"
-                Dim rdo As New CtrlRuler
-                myDrapCan0.Children.Add(rdo)
+                Dim oTool As New CtrlRuler
+                myDrapCan0.Children.Add(oTool)
                 ' Only the ruler rotates about a point outside its own box; the other tools rotate
                 ' about their top-left corner.
-                rdo.RenderTransformOrigin = New Point(-0.5, -0.5)
-                Canvas.SetLeft(rdo, -Canvas.GetLeft(myDrapCan0))
-                Canvas.SetTop(rdo, -Canvas.GetTop(myDrapCan0))
-                CurTool = rdo
-                AddHandler rdo.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
-                AddHandler rdo.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
-                AddHandler rdo.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
+                oTool.RenderTransformOrigin = New Point(-0.5, -0.5)
+                Canvas.SetLeft(oTool, -Canvas.GetLeft(myDrapCan0))
+                Canvas.SetTop(oTool, -Canvas.GetTop(myDrapCan0))
+                CurTool = oTool
+                AddHandler oTool.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
+                AddHandler oTool.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
+                AddHandler oTool.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
             Case "levelruler"
-                Dim rdo As New CtrlHorizonRuler
-                myDrapCan0.Children.Add(rdo)
-                rdo.RenderTransformOrigin = New Point(0.0, 0.0)
-                Canvas.SetLeft(rdo, -Canvas.GetLeft(myDrapCan0))
-                Canvas.SetTop(rdo, -Canvas.GetTop(myDrapCan0))
-                CurTool = rdo
-                AddHandler rdo.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
-                AddHandler rdo.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
-                AddHandler rdo.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
+                Dim oTool As New CtrlHorizonRuler
+                myDrapCan0.Children.Add(oTool)
+                oTool.RenderTransformOrigin = New Point(0.0, 0.0)
+                Canvas.SetLeft(oTool, -Canvas.GetLeft(myDrapCan0))
+                Canvas.SetTop(oTool, -Canvas.GetTop(myDrapCan0))
+                CurTool = oTool
+                AddHandler oTool.PreviewMouseLeftButtonDown, AddressOf SurveyTool_PreviewMouseLeftButtonDown
+                AddHandler oTool.PreviewMouseMove, AddressOf SurveyTool_PreviewMouseMove
+                AddHandler oTool.PreviewMouseLeftButtonUp, AddressOf SurveyTool_PreviewMouseLeftButtonUp
         End Select
         If CurTool IsNot Nothing Then Pscs.DragCanvas.SetCanBeDragged(CurTool, CuMode = opMode.Arrow)
     End Sub
@@ -273,7 +273,6 @@ Partial Public Class PageNormal
                 If bolDrawing = True Then
                     p = Mouse.GetPosition(myDrapCan0)
                     If p = op Then Exit Sub
-                    Dim offsetY As Double = p.Y - op.Y
                 End If
 
             Case opMode.Move
@@ -323,10 +322,10 @@ Partial Public Class PageNormal
                                         InkCanvas.SetLeft(tc, InkCanvas.GetLeft(tc) + p.X - op.X + delta)
                                     Case Else
                                         For i As Int16 = 0 To CType(tc, BaseSp).pts.Count - 1
-                                            Dim my As Point
-                                            my.X = CType(tc, BaseSp).pts(i).x + p.X - op.X + delta
-                                            my.Y = CType(tc, BaseSp).pts(i).y
-                                            CType(tc, BaseSp).pts(i) = my
+                                            Dim ptMoved As Point
+                                            ptMoved.X = CType(tc, BaseSp).pts(i).x + p.X - op.X + delta
+                                            ptMoved.Y = CType(tc, BaseSp).pts(i).y
+                                            CType(tc, BaseSp).pts(i) = ptMoved
                                         Next
                                         CType(tc, BaseSp).ShowCtrlPoint(True)
                                         CType(tc, BaseSp).InvalidateVisual()
@@ -405,10 +404,10 @@ Partial Public Class PageNormal
                                         InkCanvas.SetTop(tc, InkCanvas.GetTop(tc) + p.Y - op.Y + deltaY)
                                     Case Else
                                         For i As Int16 = 0 To CType(tc, BaseSp).pts.Count - 1
-                                            Dim my As Point
-                                            my.X = CType(tc, BaseSp).pts(i).x
-                                            my.Y = CType(tc, BaseSp).pts(i).y + p.Y - op.Y + deltaY
-                                            CType(tc, BaseSp).pts(i) = my
+                                            Dim ptMoved As Point
+                                            ptMoved.X = CType(tc, BaseSp).pts(i).x
+                                            ptMoved.Y = CType(tc, BaseSp).pts(i).y + p.Y - op.Y + deltaY
+                                            CType(tc, BaseSp).pts(i) = ptMoved
                                         Next
                                         CType(tc, BaseSp).ShowCtrlPoint(True)
                                         CType(tc, BaseSp).InvalidateVisual()
@@ -459,11 +458,10 @@ Partial Public Class PageNormal
                 p.Y = p.Y + 30 \ 4
                 If bolDrawing Then
 
-                    Dim myRad As Double = mRadiansToDegrees
 
-                    Dim angleOP1 As Double = Math.Atan2(op.Y - CP.Y, op.X - CP.X) * myRad
+                    Dim angleOP1 As Double = Math.Atan2(op.Y - CP.Y, op.X - CP.X) * mRadiansToDegrees
 
-                    Dim angleOP As Double = Math.Atan2(p.Y - CP.Y, p.X - CP.X) * myRad
+                    Dim angleOP As Double = Math.Atan2(p.Y - CP.Y, p.X - CP.X) * mRadiansToDegrees
 
                     ' op is replaced by p after each move, so AngRot receives only the angle swept
                     ' since the previous move, not a total. CurTool is untyped, so AngRot is
@@ -486,11 +484,7 @@ Partial Public Class PageNormal
         Dim ScreenWidth As Integer = ScrW
         Dim ScreenHeight As Integer = ScrH
 
-        Dim imgWidth As Integer = ScreenWidth
-        Dim imgHeight As Integer = ScreenHeight
-
-
-        Dim bmpRender As New RenderTargetBitmap(imgWidth, imgHeight, 96, 96, PixelFormats.Pbgra32)
+        Dim bmpRender As New RenderTargetBitmap(ScreenWidth, ScreenHeight, 96, 96, PixelFormats.Pbgra32)
 
         ' The whole page is rendered at 96 DPI, including any spotlight mask or magnifier that is
         ' showing.
@@ -506,9 +500,9 @@ Partial Public Class PageNormal
         filepath = My.Application.Info.DirectoryPath + "\cache\" + guid_name
         myBitmapEncoder = New PngBitmapEncoder '创建方式
         myBitmapEncoder.Frames.Add(BitmapFrame.Create(bmpRender))
-        Dim ms As FileStream = File.Create(filepath)
-        myBitmapEncoder.Save(ms) '保存
-        ms.Close()
+        Dim fs As FileStream = File.Create(filepath)
+        myBitmapEncoder.Save(fs) '保存
+        fs.Close()
 
         ' A Bitmap loaded from a file keeps that file open for as long as the Bitmap lives, so the
         ' one of the last capture is let go first.

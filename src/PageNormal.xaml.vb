@@ -44,7 +44,7 @@ Partial Public Class PageNormal
     ''' Alpha 10 of 255 is about 4% opacity.
     ''' </summary>
     Private bshTranSemi As New SolidColorBrush(Color.FromArgb(CType(10, Byte), CType(0, Byte), CType(0, Byte), CType(255, Byte))) '半透明，有底色兰色
-    Dim R As System.Windows.Shapes.Shape
+    Dim mHitShape As System.Windows.Shapes.Shape
     Dim CuShape As System.Windows.Shapes.Shape
     Dim CuStroke As Windows.Ink.Stroke
     Dim CuTextBox As CtrlTextBox
@@ -237,7 +237,7 @@ Partial Public Class PageNormal
         End Get
         Set(ByVal value As Short)
             'example code: set back cavans's drawing attributes (new white brush for new strokes in erase mode)
-            Me.mInkW = CType(value, Short)
+            Me.mInkW = value
             If Me.CuMode = opMode.Pen Then
                 ' In Pen mode the tip is flattened to a third of the width at 45 degrees, e.g.
                 ' width 6 gives height 2. Otherwise the tip is round, with height equal to width.
@@ -288,7 +288,7 @@ Partial Public Class PageNormal
         End Get
         Set(ByVal value As Short)
             'example code: set back cavans's drawing attributes (new white brush for new strokes in erase mode)
-            Me.mInkH = CType(value, Short)
+            Me.mInkH = value
             ' A zero or negative height is raised to 1. The tip angle is left as the width setter
             ' set it.
             If Me.mInkH < 1 Then Me.mInkH = 1
@@ -671,7 +671,7 @@ Partial Public Class PageNormal
     ''' video as Background, so every child on them was drawn there (1); any other layer keeps its
     ''' children (2).
     ''' </summary>
-    Private Function isWhat(ByVal can As InkCanvas) As Short
+    Private Function GetInkCanKind(ByVal can As InkCanvas) As Short
         Select Case can.GetType.Name
             Case "InkCanvas", "InkCanImage", "InkCanVideo"
                 Return 1
