@@ -30,8 +30,8 @@ Public Class MyVisualHost
     ''' The new mode takes effect only on the next ShowWaterMarkInfo call; text already drawn keeps
     ''' its color.
     ''' </summary>
-    Public Sub SetCuPageMode(ByVal i As ModMain.BgMode)
-        CuPageMade = i
+    Public Sub SetCuPageMode(ByVal mode As ModMain.BgMode)
+        CuPageMade = mode
 
     End Sub
 

@@ -106,16 +106,16 @@ Public Class spCircle3
 
         If y2 <> cy1 And y3 <> cy2 Then
             ' Each bisector's slope is the negative reciprocal of its segment's slope.
-            Dim m1 As Double = CDbl((cx1 - x2) / (y2 - cy1))
-            Dim m2 As Double = CDbl((cx2 - x3) / (y3 - cy2))
+            Dim m1 As Double = (cx1 - x2) / (y2 - cy1)
+            Dim m2 As Double = (cx2 - x3) / (y3 - cy2)
 
             ' The intercept makes each bisector pass through its segment's midpoint.
-            Dim c1 = CDbl((cx1 * x2 + (cy1 * y2) - (cy1 ^ 2) - (cx1 ^ 2)) / (y2 - cy1))
-            Dim c2 = CDbl((cx2 * x3 + (cy2 * y3) - (cy2 ^ 2) - (cx2 ^ 2)) / (y3 - cy2))
+            Dim c1 = (cx1 * x2 + (cy1 * y2) - (cy1 ^ 2) - (cx1 ^ 2)) / (y2 - cy1)
+            Dim c2 = (cx2 * x3 + (cy2 * y3) - (cy2 ^ 2) - (cx2 ^ 2)) / (y3 - cy2)
 
             If Not m1 = m2 Then
-                Dim x = CDbl((c2 - c1) / (m1 - m2))
-                Dim y = CDbl(m1 * x + c1)
+                Dim x = (c2 - c1) / (m1 - m2)
+                Dim y = m1 * x + c1
                 Return New Point(x, y)
             End If
         End If
@@ -152,10 +152,10 @@ Public Class spCircle3
     ''' </summary>
     Public Overrides Sub Move(ByVal x As Double, ByVal y As Double)
         Dim i As Short
-        Dim pFrom As Point
+        Dim ptNew As Point
         For i = 0 To pts.Count - 1
-            pFrom = New Point(pts(i).x + x, pts(i).y + y)
-            pts(i) = pFrom
+            ptNew = New Point(pts(i).x + x, pts(i).y + y)
+            pts(i) = ptNew
         Next i
         Me.InvalidateVisual()
         Ctr1.CenterPt = Pt(0)
@@ -203,20 +203,20 @@ Public Class spCircle3
 
     End Sub
     Private Sub ctr_PreviewMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
-        Dim r As SpPoint = CType(sender, SpPoint)
-        Dim pFrom As Point = e.GetPosition(CanParent)
+        Dim ctr As SpPoint = CType(sender, SpPoint)
+        Dim ptMouse As Point = e.GetPosition(CanParent)
         If bolMoving Then
             ' The tag set in the constructor picks which point this handle drives.
-            Select Case r.Tag.ToString
+            Select Case ctr.Tag.ToString
                 Case "c1"
-                    SetPoint(0, pFrom)
-                    r.CenterPt = pFrom
+                    SetPoint(0, ptMouse)
+                    ctr.CenterPt = ptMouse
                 Case "c2"
-                    SetPoint(1, pFrom)
-                    r.CenterPt = pFrom
+                    SetPoint(1, ptMouse)
+                    ctr.CenterPt = ptMouse
                 Case "c3"
-                    SetPoint(2, pFrom)
-                    r.CenterPt = pFrom
+                    SetPoint(2, ptMouse)
+                    ctr.CenterPt = ptMouse
             End Select
 
             Me.InvalidateVisual()

@@ -138,13 +138,13 @@ Public Class spCooidinate
     End Sub
 
     Private Sub ctr_PreviewMouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseEventArgs)
-        Dim pcp As SpPoint = CType(sender, SpPoint)
+        Dim ctr As SpPoint = CType(sender, SpPoint)
         Dim p As Point = e.GetPosition(CanParent)
 
         If bolMoving Then
             ' These cases must match the Tag strings set in the constructor, or a drag of that
             ' handle does nothing.
-            Select Case pcp.Tag.ToString()
+            Select Case ctr.Tag.ToString()
                 Case "c1"
                     ' p2 must be computed before pts(0) is overwritten. Dragging c1 shifts pts(1)
                     ' by the same offset, so the axes move without resizing.
@@ -152,13 +152,13 @@ Public Class spCooidinate
                     pts(0) = p
                     SetPoint(1, p2)
 
-                    pcp.CenterPt = p
+                    ctr.CenterPt = p
                     Ctr2.CenterPt = p2
                 Case "c2"
                     ' Dragging c2 moves only the second point, which changes the axis lengths
                     ' around an unchanged centre.
                     SetPoint(1, p)
-                    pcp.CenterPt = p
+                    ctr.CenterPt = p
             End Select
 
             Me.InvalidateVisual()

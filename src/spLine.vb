@@ -93,7 +93,6 @@ Public Class spLine
         ' Capturing keeps move and up events on this handle even when a fast drag leaves it
         ' behind.
         shp.CaptureMouse()
-        Dim E2 As New EventArgs
         RaiseEvent CtrlChangeBegin(Me, pts)
     End Sub
     Private Sub ctr_PreviewMouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs)

@@ -65,13 +65,13 @@ Public Class spTriangle
                 Dim Pt2 As Point = CType(pts(1), Point)
                 Dim Pt3 As Point = CType(pts(2), Point)
                 Dim StreamLine1 As New StreamGeometry
-                Dim StlistPt1 As StreamGeometryContext = StreamLine1.Open()
+                Dim ctx As StreamGeometryContext = StreamLine1.Open()
                 ' The figure is filled and closed, so the third side is drawn without another
                 ' LineTo.
-                StlistPt1.BeginFigure(Pt1, True, True)
-                StlistPt1.LineTo(Pt2, True, False)
-                StlistPt1.LineTo(Pt3, True, False)
-                StlistPt1.Close()
+                ctx.BeginFigure(Pt1, True, True)
+                ctx.LineTo(Pt2, True, False)
+                ctx.LineTo(Pt3, True, False)
+                ctx.Close()
                 PG.AddGeometry(StreamLine1)
                 Return PG
             End If
@@ -107,10 +107,10 @@ Public Class spTriangle
     ''' </summary>
     Public Overrides Sub Move(ByVal x As Double, ByVal y As Double)
         Dim i As Short
-        Dim pFrom As Point
+        Dim ptNew As Point
         For i = 0 To pts.Count - 1
-            pFrom = New Point(pts(i).x + x, pts(i).y + y)
-            pts(i) = pFrom
+            ptNew = New Point(pts(i).x + x, pts(i).y + y)
+            pts(i) = ptNew
         Next i
         Me.InvalidateVisual()
         Ctr1.CenterPt = Pt(0)
@@ -155,20 +155,20 @@ Public Class spTriangle
         RaiseEvent CtrlChangeBegin(Me, pts)
     End Sub
     Private Sub ctr_PreviewMouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
-        Dim r As SpPoint = CType(sender, SpPoint)
-        Dim pFrom As Point = e.GetPosition(CanParent)
+        Dim ctr As SpPoint = CType(sender, SpPoint)
+        Dim ptMouse As Point = e.GetPosition(CanParent)
         If bolMoving Then
             ' The tag set in the constructor picks which point this handle drives.
-            Select Case r.Tag.ToString
+            Select Case ctr.Tag.ToString
                 Case "c1"
-                    SetPoint(0, pFrom)
-                    r.CenterPt = pFrom
+                    SetPoint(0, ptMouse)
+                    ctr.CenterPt = ptMouse
                 Case "c2"
-                    SetPoint(1, pFrom)
-                    r.CenterPt = pFrom
+                    SetPoint(1, ptMouse)
+                    ctr.CenterPt = ptMouse
                 Case "c3"
-                    SetPoint(2, pFrom)
-                    r.CenterPt = pFrom
+                    SetPoint(2, ptMouse)
+                    ctr.CenterPt = ptMouse
             End Select
 
             Me.InvalidateVisual()
