@@ -22,7 +22,7 @@ Public Class COfficeFileAnnote
         Dim strExcelCaption As String
         Dim strWordCaption As String
         Dim strPPTCaption As String
-        Dim bIsExcelActive0, bIsWordActive0, bIsPPTActive0 As Boolean
+        Dim bIsExcelHidden, bIsWordHidden, bIsPPTHidden As Boolean
         Dim iThreeAppsCaptions() As String
         Dim iRet As Integer
         Dim appTypeArry() As EffectiveAppType
@@ -46,49 +46,49 @@ Public Class COfficeFileAnnote
         ' This placeholder caption stands for a minimized or absent Excel, and it is still handed
         ' to the Z-order search.
         strExcelCaption = "**??"
-        bIsExcelActive0 = True
+        bIsExcelHidden = True
         If bIsExcelActive = True Then
             Select Case mExcelApp.WindowState
                 Case = Microsoft.Office.Interop.Excel.XlWindowState.xlMinimized
                 Case Else
                     strExcelCaption = mExcelApp.Caption
-                    bIsExcelActive0 = False
+                    bIsExcelHidden = False
             End Select
         End If
 
         strWordCaption = "**??"
-        bIsWordActive0 = True
+        bIsWordHidden = True
         If bIsWordActive = True Then
             Select Case mWordApp.WindowState
                 Case = Microsoft.Office.Interop.Word.WdWindowState.wdWindowStateMinimize
                 Case Else
                     strWordCaption = mWordApp.Caption
-                    bIsWordActive0 = False
+                    bIsWordHidden = False
             End Select
         End If
 
         strPPTCaption = "**??"
-        bIsPPTActive0 = True
+        bIsPPTHidden = True
         If bIsPPTActive = True Then
             Select Case mPPTApp.WindowState
                 Case = Microsoft.Office.Interop.PowerPoint.PpWindowState.ppWindowMinimized
                 Case Else
                     strPPTCaption = mPPTApp.Caption
-                    bIsPPTActive0 = False
+                    bIsPPTHidden = False
             End Select
         End If
 
-        ' A minimized or absent app has its 0 flag set to True. With exactly one visible app it is
+        ' A minimized or absent app has its Hidden flag set to True. With exactly one visible app it is
         ' chosen directly; with two or three the Z-order decides.
-        If bIsExcelActive0 = True And bIsWordActive0 = True And bIsPPTActive0 = True Then
+        If bIsExcelHidden = True And bIsWordHidden = True And bIsPPTHidden = True Then
             Return False
-        ElseIf bIsExcelActive0 = False And (bIsWordActive0 = True And bIsPPTActive0 = True) Then
+        ElseIf bIsExcelHidden = False And (bIsWordHidden = True And bIsPPTHidden = True) Then
             mEffectiveAppType = EffectiveAppType.APP_EXCEL
             Return True
-        ElseIf bIsWordActive0 = False And (bIsExcelActive0 = True And bIsPPTActive0 = True) Then
+        ElseIf bIsWordHidden = False And (bIsExcelHidden = True And bIsPPTHidden = True) Then
             mEffectiveAppType = EffectiveAppType.APP_WORD
             Return True
-        ElseIf bIsPPTActive0 = False And (bIsWordActive0 = True And bIsExcelActive0 = True) Then
+        ElseIf bIsPPTHidden = False And (bIsWordHidden = True And bIsExcelHidden = True) Then
             mEffectiveAppType = EffectiveAppType.APP_PPT
             Return True
         Else
@@ -309,7 +309,7 @@ Public Class COfficeFileAnnote
         Dim wrdLeft, wrdTop As Integer
         Dim wpercentage As Double
         Dim ptx, pty As Single
-        Dim SLine As Microsoft.Office.Interop.Word.FreeformBuilder
+        Dim wrdFreeformBuilder As Microsoft.Office.Interop.Word.FreeformBuilder
         Dim ptInex As Integer
 
         Dim iptCollectionOKState As Boolean
@@ -341,7 +341,7 @@ Public Class COfficeFileAnnote
 
         bIs1stPt = False
 
-        SLine = Nothing
+        wrdFreeformBuilder = Nothing
         Try
 
             For Each sp As StylusPoint In ptCollection
@@ -351,23 +351,23 @@ Public Class COfficeFileAnnote
                 pty = (sp.Y - wrdTop) * (3.0 / 4.0) / wpercentage
 
                 If bIs1stPt = True Then
-                    SLine.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
+                    wrdFreeformBuilder.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
                 Else
-                    SLine = mWordApp.ActiveDocument.Shapes.BuildFreeform(Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
+                    wrdFreeformBuilder = mWordApp.ActiveDocument.Shapes.BuildFreeform(Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
                     bIs1stPt = True
 
                     If ptCollection.Count = 1 Then
                         ptx = ptx + 1.0
                         pty = pty + 1.0
-                        SLine.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
+                        wrdFreeformBuilder.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
                     End If
 
                 End If
             Next
 
-            If SLine Is Nothing = False Then
+            If wrdFreeformBuilder Is Nothing = False Then
                 Dim wrdShape As Microsoft.Office.Interop.Word.Shape
-                wrdShape = SLine.ConvertToShape()
+                wrdShape = wrdFreeformBuilder.ConvertToShape()
 
                 wrdShape.Line.Weight = CSng(lineWidth * wpercentage)
                 wrdShape.Line.ForeColor.RGB = RGB(clr.R, clr.G, clr.B)
@@ -423,8 +423,8 @@ Public Class COfficeFileAnnote
         ' Exceptions from drawing are swallowed here, so this returns True once the input and
         ' position checks pass.
         Try
-            Dim pptSlideShape As Microsoft.Office.Interop.PowerPoint.FreeformBuilder
-            pptSlideShape = Nothing
+            Dim pptFreeformBuilder As Microsoft.Office.Interop.PowerPoint.FreeformBuilder
+            pptFreeformBuilder = Nothing
             For Each sp As StylusPoint In ptCollection
                 ' This is the same conversion as Word. In slide show mode the left and top come
                 ' from the slide show window, so points are relative to it.
@@ -432,27 +432,27 @@ Public Class COfficeFileAnnote
                 pty = (sp.Y - pptTop) * (3.0 / 4.0) / pptpercentage
 
                 If bIs1stPt = True Then
-                    pptSlideShape.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
+                    pptFreeformBuilder.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
                 Else
                     If isSlideFullScreen = True Then
-                        pptSlideShape = mPPTApp.ActivePresentation.SlideShowWindow.View.Slide.Shapes.BuildFreeform(Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
+                        pptFreeformBuilder = mPPTApp.ActivePresentation.SlideShowWindow.View.Slide.Shapes.BuildFreeform(Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
                     Else
-                        pptSlideShape = mPPTApp.ActiveWindow.View.Slide.Shapes.BuildFreeform(Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
+                        pptFreeformBuilder = mPPTApp.ActiveWindow.View.Slide.Shapes.BuildFreeform(Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
                     End If
 
                     If ptCollection.Count = 1 Then
                         ptx = ptx + 1.0
                         pty = pty + 1.0
-                        pptSlideShape.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
+                        pptFreeformBuilder.AddNodes(Microsoft.Office.Core.MsoSegmentType.msoSegmentCurve, Microsoft.Office.Core.MsoEditingType.msoEditingCorner, ptx, pty)
                     End If
 
                     bIs1stPt = True
                 End If
             Next
 
-            If pptSlideShape Is Nothing = False Then
+            If pptFreeformBuilder Is Nothing = False Then
                 Dim pptShape As Microsoft.Office.Interop.PowerPoint.Shape
-                pptShape = pptSlideShape.ConvertToShape()
+                pptShape = pptFreeformBuilder.ConvertToShape()
                 pptShape.Line.Weight = CSng(lineWidth * pptpercentage)
                 pptShape.Line.ForeColor.RGB = RGB(clr.R, clr.G, clr.B)
                 pptShape.Line.Transparency = CSng(1.0 - clr.A / 255.0)

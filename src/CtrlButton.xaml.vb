@@ -222,24 +222,24 @@ Partial Public Class CtrlButton
     Private Sub CtrlButton_MouseEnter(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseEnter
         If Not mIsFocus Then
 
-            Dim p1 As Point = e.GetPosition(Me)
+            Dim pt As Point = e.GetPosition(Me)
             If mIsSmall Then
                 ' X equal to the main width counts as the main part. Only X beyond it belongs to
                 ' the arrow part.
-                If 0 <= p1.X And p1.X <= sMyWidth Then
+                If 0 <= pt.X And pt.X <= sMyWidth Then
                     Rect1.Stroke = Brushes.LightSkyBlue
                     Rect1.Fill = brshEnter
 
-                ElseIf sMyWidth < p1.X And p1.X <= sMyWidth + sMenuWidth Then
+                ElseIf sMyWidth < pt.X And pt.X <= sMyWidth + sMenuWidth Then
                     Rect2.Stroke = Brushes.LightSkyBlue
                     Rect2.Fill = brshEnter
                 End If
             Else
-                If 0 <= p1.X And p1.X <= MyWidth Then
+                If 0 <= pt.X And pt.X <= MyWidth Then
                     Rect1.Stroke = Brushes.LightSkyBlue
                     Rect1.Fill = brshEnter
 
-                ElseIf MyWidth < p1.X And p1.X <= MyWidth + MenuWidth Then
+                ElseIf MyWidth < pt.X And pt.X <= MyWidth + MenuWidth Then
                     Rect2.Stroke = Brushes.LightSkyBlue
                     Rect2.Fill = brshEnter
                 End If
@@ -249,15 +249,15 @@ Partial Public Class CtrlButton
 
     Private Sub CtrlButton_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseMove
         If Not mIsFocus Then
-            Dim p1 As Point = e.GetPosition(Me)
+            Dim pt As Point = e.GetPosition(Me)
             If mIsSmall Then
-                If 0 <= p1.X And p1.X <= sMyWidth Then
+                If 0 <= pt.X And pt.X <= sMyWidth Then
                     Rect1.Stroke = Brushes.LightSkyBlue
                     Rect1.Fill = brshEnter
                     Rect2.Stroke = brshBorderNoFocus
                     Rect2.Fill = brshTran
 
-                ElseIf sMyWidth < p1.X And p1.X <= sMyWidth + sMenuWidth Then
+                ElseIf sMyWidth < pt.X And pt.X <= sMyWidth + sMenuWidth Then
                     ' Hovering the arrow also highlights the main part, so the two parts read as
                     ' one button.
                     Rect1.Stroke = Brushes.LightSkyBlue
@@ -272,13 +272,13 @@ Partial Public Class CtrlButton
                 End If
             Else
 
-                If 0 <= p1.X And p1.X <= MyWidth Then
+                If 0 <= pt.X And pt.X <= MyWidth Then
                     Rect1.Stroke = Brushes.LightSkyBlue
                     Rect1.Fill = brshEnter
                     Rect2.Stroke = brshBorderNoFocus
                     Rect2.Fill = brshTran
 
-                ElseIf MyWidth < p1.X And p1.X <= MyWidth + MenuWidth Then
+                ElseIf MyWidth < pt.X And pt.X <= MyWidth + MenuWidth Then
                     Rect1.Stroke = Brushes.LightSkyBlue
                     Rect1.Fill = brshEnter
                     Rect2.Stroke = Brushes.LightSkyBlue

@@ -114,8 +114,8 @@ Public Class KeywordsCookies
                 If (xe.Name = hashcodeStr) Then
                     Dim subNodes As XmlNodeList = xe.ChildNodes
                     thashShouldMatch = xe
-                    For Each substrname In subNodes 'search subcontional
-                        Dim xr As XmlElement = CType(substrname, XmlElement)
+                    For Each subNode In subNodes 'search subcontional
+                        Dim xr As XmlElement = CType(subNode, XmlElement)
                         subcount += 1
                         If (xr.GetAttribute("id") = saveSubDir) Then
                             Dim childKeywordNodes As XmlNodeList = xr.ChildNodes

@@ -74,7 +74,7 @@ Partial Public Class Link
 
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnBrowse.Click
+    Private Sub btnBrowse_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnBrowse.Click
         Dim openFile1 As New System.Windows.Forms.OpenFileDialog()
         Dim strFilter As String
 

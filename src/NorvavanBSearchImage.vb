@@ -155,7 +155,7 @@ Public Class NorvavanBSearchImage
 
     Private Function DownLoadImagesSync() As Boolean
         Dim imgdlcount As Integer
-        Dim imgsaveDir As String = CStr(mDownloadSavePath + "\" + gKeywordsCookies.ImageSaveDir)
+        Dim imgsaveDir As String = mDownloadSavePath + "\" + gKeywordsCookies.ImageSaveDir
         Dim imgdlcountLimit As Integer
         Dim imgsavefullfile As String
         Dim i As Integer
@@ -177,7 +177,7 @@ Public Class NorvavanBSearchImage
 
     Private Function DownLoadImagesASync() As Boolean
         Dim imgdlcount As Integer
-        Dim imgsaveDir As String = CStr(mDownloadSavePath + "\" + gKeywordsCookies.ImageSaveDir)
+        Dim imgsaveDir As String = mDownloadSavePath + "\" + gKeywordsCookies.ImageSaveDir
         Dim imgdlcountLimit As Integer
         Dim imgsavefullfile As String
         Dim i As Integer
@@ -379,11 +379,11 @@ Public Class NorvavanBSearchImage
             ' The chosen index is kept in mCurSelectedAccountKey, which MakeRequest uses to flag
             ' the key on a balance failure.
             mCurSelectedAccountKey = CShort(mRandom.Next(keyCount))
-            Dim errorTemp As String = ""
+            Dim readAccountKey As String = ""
             ' Get_accountKey returning False means the key was read and can be used; True leaves
             ' the result empty.
-            If Not gBSearchConfig.Get_accountKey(mCurSelectedAccountKey, errorTemp) Then
-                keySelectedAccountKey = errorTemp
+            If Not gBSearchConfig.Get_accountKey(mCurSelectedAccountKey, readAccountKey) Then
+                keySelectedAccountKey = readAccountKey
                 Exit While
             End If
         End While
@@ -530,31 +530,31 @@ Public Class NorvavanImageSearchUlity
     End Sub
 
     Public Sub ShowNextPage()
-        Dim remainder As Integer
+        Dim prePageCount As Integer
         Dim indexB As Integer
         Dim isPageShotsCompleted As Boolean
         Dim imagesPerPage As Byte
         Dim nextindex As Integer
         Dim restimages As Integer
-        Dim isDownloadCompleted As Boolean
+        Dim isMoreToDownload As Boolean
 
         imagesPerPage = NorvavanBSearchImage.gBSearchConfig.Get_imagesPerPage()
-        remainder = mCurPageIndex - 1
-        If remainder < 0 Then
-            remainder = 0
+        prePageCount = mCurPageIndex - 1
+        If prePageCount < 0 Then
+            prePageCount = 0
         End If
 
         ' A page is complete once it shows imagesPerPage images, and then the next page starts.
         ' With 20 per page and page 1 showing 20: indexB = 0*20 + 20 = 20, the page becomes 2, and
         ' with 35 images, 20 to 34 are shown.
         isPageShotsCompleted = (imagesPerPage - mCurPageShows) <= 0
-        indexB = CInt(remainder) * imagesPerPage + CInt(mCurPageShows)
+        indexB = prePageCount * imagesPerPage + mCurPageShows
 
         If isPageShotsCompleted = True Then
             mCurPageIndex += CShort(1)
         End If
 
-        nextindex = CInt(mValidImageNameList.Count)
+        nextindex = mValidImageNameList.Count
         restimages = nextindex - indexB
         If isPageShotsCompleted = False Then
         End If
@@ -562,13 +562,13 @@ Public Class NorvavanImageSearchUlity
         ' True while a search runs and total downloads are below the configured maximum. An
         ' exhausted list then asks for another batch instead of disabling the next button; a
         ' keyword shown from its folder alone has no search to ask.
-        isDownloadCompleted = mNorvavanBSearchImage IsNot Nothing AndAlso (mTotalDownloads < NorvavanBSearchImage.gBSearchConfig.Get_maxDownloads())
+        isMoreToDownload = mNorvavanBSearchImage IsNot Nothing AndAlso (mTotalDownloads < NorvavanBSearchImage.gBSearchConfig.Get_maxDownloads())
         If mCurPageIndex = 2 Then
             EnablePrePageButton(True)
         End If
 
         If restimages <= 0 Then
-            If isDownloadCompleted Then
+            If isMoreToDownload Then
                 ' A full page gives way to the next one, which the new batch fills as it arrives.
                 If isPageShotsCompleted Then
                     mPhotos.Clear()
@@ -590,7 +590,7 @@ Public Class NorvavanImageSearchUlity
             If showpagecount > imagesPerPage Then
                 showpagecount = imagesPerPage
             Else
-                If isDownloadCompleted = False Then
+                If isMoreToDownload = False Then
                     EnableNextPageButton(False)
                 End If
             End If
@@ -616,7 +616,7 @@ Public Class NorvavanImageSearchUlity
             imagesPerPage = NorvavanBSearchImage.gBSearchConfig.Get_imagesPerPage()
             ' Earlier pages are always full, so page p shows images (p-1)*n to p*n-1. With 20 per
             ' page, going back to page 2 shows 20 to 39.
-            Dim preindexE As Short = CShort(mCurPageIndex * imagesPerPage)
+            Dim preindexE As Short = mCurPageIndex * imagesPerPage
             Dim preindexB As Integer = preindex * imagesPerPage
             indexB = preindexE - 1
             For i As Integer = preindexB To indexB

@@ -68,14 +68,14 @@ Partial Public Class WinOption
     End Sub
 
     Private Sub LoadOption()
-        Dim checkbox1 As CheckBox
+        Dim oCheckBox As CheckBox
         For nn As Int16 = 0 To 4
             ' Looks the boxes up by their names CheckBox1 to CheckBox5, not by their order in the
             ' markup.
-            checkbox1 = Canvas1.FindName("CheckBox" & (nn + 1))
+            oCheckBox = Canvas1.FindName("CheckBox" & (nn + 1))
             ' sBackMode must hold at least five characters. Any character other than "1" leaves
             ' that box unchecked.
-            checkbox1.IsChecked = IIf(sBackMode.Substring(nn, 1) = "1", True, False)
+            oCheckBox.IsChecked = IIf(sBackMode.Substring(nn, 1) = "1", True, False)
         Next
         If isMiniToolBar = 1 Then
             rbMini.IsChecked = True
@@ -87,7 +87,7 @@ Partial Public Class WinOption
         chkDisPage.IsChecked = bolDispPageNum
     End Sub
 
-    Private Sub CheckBox2_Checked(sender As Object, e As System.Windows.RoutedEventArgs) Handles CheckBox1.Checked, CheckBox1.Unchecked, CheckBox2.Checked, CheckBox2.Unchecked, CheckBox3.Checked, CheckBox3.Unchecked, CheckBox4.Checked, CheckBox4.Unchecked, CheckBox5.Checked, CheckBox5.Unchecked
+    Private Sub CheckBox_CheckedChanged(sender As Object, e As System.Windows.RoutedEventArgs) Handles CheckBox1.Checked, CheckBox1.Unchecked, CheckBox2.Checked, CheckBox2.Unchecked, CheckBox3.Checked, CheckBox3.Unchecked, CheckBox4.Checked, CheckBox4.Unchecked, CheckBox5.Checked, CheckBox5.Unchecked
         ' Skipped while LoadOption fills the boxes, so loading does not save settings back.
         If bolLoaded = False Then Exit Sub
         Dim SelCheckBox As CheckBox = sender
